@@ -1,0 +1,28 @@
+using System;
+using System.Windows.Forms;
+using System.Reflection;
+using FensaRex.TestComplete.ControlsSupport;
+using FensaRex.TestComplete.CustomControls;
+using FensaRex.TestComplete.ThirdPartyControls;
+
+namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport {
+    /// <summary>
+    /// Records a scroll-bar position step with the control's Value each time ValueChanged fires.
+    /// </summary>
+    public class ScrollBarCustomDrawRecordingProvider : EventHandlersList {
+        public ScrollBarCustomDrawRecordingProvider() : base() {
+            this.RegisterEvent("ValueChanged", new EventHandler(this.OnValueChanged));
+        }
+        public void OnValueChanged(object sender, System.EventArgs e) {
+            if(sender != null) {
+                IRecordingEvent rec_event = this.CreateEvent(ControlEventType.CM_ScrollBar_wPosition_Event);
+                Type sender_type = sender.GetType();
+                PropertyInfo valuePi = sender_type.GetProperty("Value");
+                object valueResObj = valuePi.GetValue(sender, null);
+                // Value is passed boxed as read, with no type conversion.
+                rec_event.SetData(ControlEventData.CM_ScrollBar_Position, valueResObj);
+                this.RecordEvent(rec_event);
+            }
+        }
+    }
+}

@@ -1,0 +1,39 @@
+using System;
+using System.Windows;
+using System.Windows.Controls;
+using FensaRex.TestComplete.AgAgent.UI.CustomControls;
+
+namespace MicrosoftAgControlsSupport
+{
+	/// <summary>
+	/// Records the full text of an auto-complete box after each change, not the typed difference.
+	/// </summary>
+	public class tcMicrosoftAgAutoCompleteBoxControlSupport : FensaRex.TestComplete.AgAgent.UI.CustomControls.BaseRecordingProvider
+	{
+		private AutoCompleteBox m_text_box;
+
+		protected override void AttachToControlEvents(System.Object control)
+		{
+            // A control of another type leaves the field null and the next line throws.
+            m_text_box = control as AutoCompleteBox;
+			m_text_box.TextChanged += new System.Windows.RoutedEventHandler(OnTextBoxTextChangedChanged);
+		}
+
+
+
+		protected override void DetachFromControlEvents()
+		{
+            m_text_box.TextChanged -= new System.Windows.RoutedEventHandler(OnTextBoxTextChangedChanged);
+        }
+
+		private void OnTextBoxTextChangedChanged(System.Object sender, System.Windows.RoutedEventArgs e)
+		{
+            System.Windows.Controls.AutoCompleteBox tb = sender as System.Windows.Controls.AutoCompleteBox;
+			// One event per TextChanged, so typing "abc" records "a", "ab" and "abc".
+			IRecordingEvent ev_desc = CreateEvent(MicrosoftAgControlsConsts.TP_MicrosoftAgAutoCompleteBoxNewTextEvent);
+			ev_desc.SetDataString(MicrosoftAgControlsConsts.TP_MicrosoftAgAutoCompleteBoxNewTextData, tb.Text);
+			RecordEvent(ev_desc);
+		}
+
+	}
+}

@@ -1,0 +1,44 @@
+using System.Runtime.InteropServices;
+using FensaRex.TestComplete;
+using Microsoft.VisualBasic.CompilerServices;
+
+namespace AddName
+{
+    public interface IMyInt1
+    {
+        void Method1_1();
+        void Method1_2(string Param1);
+    }
+
+    /// <summary>
+    /// Must be COM-visible so CreateWrapper can expose its methods to test scripts.
+    /// </summary>
+    [ComVisible(true)]
+    public class TMyClass1: IMyInt1
+    {
+        public void Method1_1()
+        {
+            ShowMessage("Method1_1 is called.", false);
+        }
+        public void Method1_2(string Param1)
+        {
+            ShowMessage("Method1_2 is called: " + Param1, true);
+        }
+        /// <summary>
+        /// X chooses the log entry type: true writes a normal message, false an error entry, so
+        /// Method1_1 always logs as an error.
+        /// </summary>
+        void ShowMessage(string Msg, bool X)
+        {
+            object log = NewLateBinding.LateGet(Connect.TC(), null, "Log", new object[0], null, null, null);
+            if (X)
+            {
+                NewLateBinding.LateCall(log, null, "Message", new object[] { Msg }, null, null, null, true);
+            }
+            else
+            {
+                NewLateBinding.LateCall(log, null, "Error", new object[] { Msg }, null, null, null, true);
+            }
+        }
+    }
+}

@@ -1,0 +1,155 @@
+using System;
+using FensaRex.TestComplete.CustomControls;
+
+namespace FensaRex.TestComplete.ControlsSupport
+{
+    /// <summary>
+    /// Contains list of standard control events.
+    /// </summary>
+    internal sealed class ControlEventType
+    {
+        // (c6c849a1-f938-4ac0-9b24-2b644be50d60): Clicked a button
+        static public readonly Guid CM_Button_ClickButton_Event         = new Guid(0xc6c849a1, 0xf938, 0x4ac0, 0x9b, 0x24, 0x2b, 0x64, 0x4b, 0xe5, 0x0d, 0x60);
+        // (452c1705-f846-4e91-a6c0-fd8a5393a567): Clicked a radiobutton
+        static public readonly Guid CM_RadioButton_ClickButton_Event    = new Guid(0x452c1705, 0xf846, 0x4e91, 0xa6, 0xc0, 0xfd, 0x8a, 0x53, 0x93, 0xa5, 0x67);
+        // (5d69e7e5-62fe-49fb-88d2-e50cbfe10eab): Clicked a checkbox
+        static public readonly Guid CM_CheckBox_ClickButton_Event       = new Guid(0x5d69e7e5, 0x62fe, 0x49fb, 0x88, 0xd2, 0xe5, 0x0c, 0xbf, 0xe1, 0x0e, 0xab);
+        // (5ace7caa-049c-4f82-9b4d-d9d20e8d1f10): Clicked a toggle button
+        static public readonly Guid CM_ToggleButton_ClickButton_Event   = new Guid(0x5ace7caa, 0x049c, 0x4f82, 0x9b, 0x4d, 0xd9, 0xd2, 0x0e, 0x8d, 0x1f, 0x10);
+        // (569bde81-3ad9-4009-8fe9-01846cab1c79): Clicked a dropdown button
+        static public readonly Guid CM_DropDownButton_ClickButton_Event = new Guid(0x569bde81, 0x3ad9, 0x4009, 0x8f, 0xe9, 0x01, 0x84, 0x6c, 0xab, 0x1c, 0x79);
+        // (9d77f132-9624-4e86-af5c-34e70c2ec91a): Click at a dropdown button (that opens a dropdown list)
+        static public readonly Guid CM_DropDownButton_DropDown_Event    = new Guid(0x9d77f132, 0x9624, 0x4e86, 0xaf, 0x5c, 0x34, 0xe7, 0x0c, 0x2e, 0xc9, 0x1a);
+        // (3048e53b-c184-4bd0-ad0b-67610a44da4c): Clicked a hyper link
+        static public readonly Guid CM_SimpleHyperLink_ClickLink_Event  = new Guid(0x3048e53b, 0xc184, 0x4bd0, 0xad, 0x0b, 0x67, 0x61, 0x0a, 0x44, 0xda, 0x4c);
+        // (98df760c-20d1-47ac-8058-a77c0cef9797): A scrollbar position has been changed
+        static public readonly Guid CM_ScrollBar_wPosition_Event        = new Guid(0x98df760c, 0x20d1, 0x47ac, 0x80, 0x58, 0xa7, 0x7c, 0x0c, 0xef, 0x97, 0x97);
+        // (222edd8a-546c-4def-bf93-8b8dea6efacf): A trackbar position has been changed
+        static public readonly Guid CM_TrackBar_wPosition_Event         = new Guid(0x222edd8a, 0x546c, 0x4def, 0xbf, 0x93, 0x8b, 0x8d, 0xea, 0x6e, 0xfa, 0xcf);
+        // (3f11c2cb-3d3a-41fd-9744-01a90962fa98): Drop-down statusbar item/panel
+        static public readonly Guid CM_DropDown_DropDown_Event          = new Guid(0x3f11c2cb, 0x3d3a, 0x41fd, 0x97, 0x44, 0x01, 0xa9, 0x09, 0x62, 0xfa, 0x98);
+        // (fc60baa3-3e03-47aa-9f79-e8b5a617d07e): Combobox item selected
+        static public readonly Guid CM_ComboBox_ClickItem_Event         = new Guid(0xfc60baa3, 0x3e03, 0x47aa, 0x9f, 0x79, 0xe8, 0xb5, 0xa6, 0x17, 0xd0, 0x7e);
+        // (e9b14f58-8ac3-47fd-956f-3fb0327e5aae): Radio item selected
+        static public readonly Guid CM_RadioGroup_ClickItem_Event       = new Guid(0xe9b14f58, 0x8ac3, 0x47fd, 0x95, 0x6f, 0x3f, 0xb0, 0x32, 0x7e, 0x5a, 0xae);
+        // (60cdc882-9200-4e6f-81a1-7f2100d81656): Checked list item selected
+        static public readonly Guid CM_CheckedListBox_CheckItem_Event   = new Guid(0x60cdc882, 0x9200, 0x4e6f, 0x81, 0xa1, 0x7f, 0x21, 0x00, 0xd8, 0x16, 0x56);
+        // (b3cdac4e-5ea1-4518-8374-60d14595c027): list item selected
+        static public readonly Guid CM_ListBox_ClickItem_Event              = new Guid(0xb3cdac4e, 0x5ea1, 0x4518, 0x83, 0x74, 0x60, 0xd1, 0x45, 0x95, 0xc0, 0x27);
+        // (9d32af47-8cfd-4515-b9c7-a71392ddeeef): Double clicked list item
+        static public readonly Guid CM_ListBox_DblClickItem_Event           = new Guid(0x9d32af47, 0x8cfd, 0x4515, 0xb9, 0xc7, 0xa7, 0x13, 0x92, 0xdd, 0xee, 0xef);
+        // (ab84c650-268f-4b81-94f1-bbc8b65f8ed5): TabControl tab selected
+        static public readonly Guid CM_TabControl_ClickTab_Event        = new Guid(0xab84c650, 0x268f, 0x4b81, 0x94, 0xf1, 0xbb, 0xc8, 0xb6, 0x5f, 0x8e, 0xd5);
+        // (0d6c9df8-9b47-4db9-96f2-479517699cc6): Closable TabControl tab closed
+        static public readonly Guid CM_ClosableTabControl_CloseTab_Event = new Guid(0x0d6c9df8, 0x9b47, 0x4db9, 0x96, 0xf2, 0x47, 0x95, 0x17, 0x69, 0x9c, 0xc6);
+        // (3c17f34d-aa92-4e15-a3ef-9cf0f5f15a92): Treeview item selected
+        static public readonly Guid CM_TreeView_ClickItem_Event         = new Guid(0x3c17f34d, 0xaa92, 0x4e15, 0xa3, 0xef, 0x9c, 0xf0, 0xf5, 0xf1, 0x5a, 0x92);
+        // (d9e9c0b2-2370-4a63-af51-9700f1a570ac): Doubkle-clicked treeview item
+        static public readonly Guid CM_TreeView_DblClickItem_Event      = new Guid(0xd9e9c0b2, 0x2370, 0x4a63, 0xaf, 0x51, 0x97, 0x00, 0xf1, 0xa5, 0x70, 0xac);
+        // (8b1b62dc-f225-4c26-9d4a-093bafd9a7a7): TreeView item expanded
+        static public readonly Guid CM_TreeView_ExpandItem_Event      = new Guid(0x8b1b62dc, 0xf225, 0x4c26, 0x9d, 0x4a, 0x09, 0x3b, 0xaf, 0xd9, 0xa7, 0xa7);
+        // (b353a5c5-234f-4919-94b5-365dc95c23e3): Grid View cell selected
+        static public readonly Guid CM_GridView_ClickCell_Event          = new Guid(0xb353a5c5, 0x234f, 0x4919, 0x94, 0xb5, 0x36, 0x5d, 0xc9, 0x5c, 0x23, 0xe3);
+        // (d1012fcb-2e14-4044-9d81-679e1ca30b11): Grid View cell double-clicked
+        static public readonly Guid CM_GridView_DblClickCell_Event      = new Guid(0xd1012fcb, 0x2e14, 0x4044, 0x9d, 0x81, 0x67, 0x9e, 0x1c, 0xa3, 0x0b, 0x11);
+        // (e8329c47-10c4-4944-8c5d-accad0cd5d96): Grid View row indicator selected
+        static public readonly Guid CM_GridView_ClickRowIndicator_Event           = new Guid(0xe8329c47, 0x10c4, 0x4944, 0x8c, 0x5d, 0xac, 0xca, 0xd0, 0xcd, 0x5d, 0x96);
+        // (e1d2f08b-6edb-499f-8d38-920b9a536487): Grid View row indicator double-clicked
+        static public readonly Guid CM_GridView_DblClickRowIndicator_Event        = new Guid(0xe1d2f08b, 0x6edb, 0x499f, 0x8d, 0x38, 0x92, 0x0b, 0x9a, 0x53, 0x64, 0x87);
+        // (06eb64ab-714e-4fad-a377-4edf71b9eb24): Grid View column header selected
+        static public readonly Guid CM_GridView_ClickColumnHeader_Event           = new Guid(0x06eb64ab, 0x714e, 0x4fad, 0xa3, 0x77, 0x4e, 0xdf, 0x71, 0xb9, 0xeb, 0x24);
+        // (23555f02-6932-450d-995b-ba08fd28a926): Grid View column header double-clicked
+        static public readonly Guid CM_GridView_DblClickColumnHeader_Event        = new Guid(0x23555f02, 0x6932, 0x450d, 0x99, 0x5b, 0xba, 0x08, 0xfd, 0x28, 0xa9, 0x26);
+        // (fb732499-e759-4e25-b6b1-e918228278d3): Grid View new row selected
+        static public readonly Guid CM_GridView_ClickNewRowCell_Event              = new Guid(0xfb732499, 0xe759, 0x4e25, 0xb6, 0xb1, 0xe9, 0x18,	0x22, 0x82, 0x78, 0xd3);
+        // (3c117b07-335d-4a07-b44c-034e3f73005d): Grid View new row double-clicked
+        static public readonly Guid CM_GridView_DblClickNewRowCell_Event           = new Guid(0x3c117b07, 0x335d, 0x4a07, 0xb4, 0x4c, 0x03, 0x4e, 0x3f, 0x73, 0x00, 0x5d);
+        // (c3b359de-93ad-4dac-b76b-311607f72918): Grid View new row indicator selected
+        static public readonly Guid CM_GridView_ClickNewRowIndicator_Event        = new Guid(0xc3b359de, 0x93ad, 0x4dac, 0xb7, 0x6b, 0x31, 0x16, 0x07, 0xf7, 0x29, 0x18);
+        // (ac81bb91-ac68-412f-a618-ce0b4536a7fd): Grid View new row indicator double-clicked
+        static public readonly Guid CM_GridView_DblClickNewRowIndicator_Event     = new Guid(0xac81bb91, 0xac68, 0x412f, 0xa6, 0x18, 0xce, 0x0b, 0x45, 0x36, 0xa7, 0xfd);
+        // (1cd43157-9a3e-42cc-94fd-d13102f96568): Clicked a Bar control item
+        static public readonly Guid CM_Bar_ClickItem_Event      = new Guid(0x1cd43157, 0x9a3e, 0x42cc, 0x94, 0xfd, 0xd1, 0x31, 0x02, 0xf9, 0x65, 0x68);
+        // (706e5342-590b-4ad9-91a1-6fbf72021c49): Double-Clicked a Bar control item
+        static public readonly Guid CM_Bar_DblClickItem_Event   = new Guid(0x706e5342, 0x590b, 0x4ad9, 0x91, 0xa1, 0x6f, 0xbf, 0x72, 0x02, 0x1c, 0x49);
+        // (b2e674d6-bf75-4494-bc96-e76d25b59f01): Toggled Checked state of a Bar control item
+        static public readonly Guid CM_Bar_CheckItem_Event      = new Guid(0xb2e674d6, 0xbf75, 0x4494, 0xbc, 0x96, 0xe7, 0x6d, 0x25, 0xb5, 0x9f, 0x01);
+        // (720c4793-3c81-4aa9-9360-618285e9f874): ExplorerBar item selected
+        static public readonly Guid CM_ExplorerBar_ClickItem_Event              = new Guid(0x720c4793, 0x3c81, 0x4aa9, 0x93, 0x60, 0x61, 0x82, 0x85, 0xe9, 0xf8, 0x74);
+        // (220321de-6b75-4f52-822c-5652660c1750): ExplorerBar group expanded
+        static public readonly Guid CM_ExplorerBar_ExpandGroup_Event    = new Guid(0x220321de, 0x6b75, 0x4f52, 0x82, 0x2c, 0x56, 0x52, 0x66, 0x0c, 0x17, 0x50);
+        // (051acd2c-9686-42a3-87fd-f75f629209ec): StatusBar item selected
+        static public readonly Guid CM_StatusBar_ClickItem_Event                = new Guid(0x051acd2c, 0x9686, 0x42a3, 0x87, 0xfd, 0xf7, 0x5f, 0x62, 0x92, 0x09, 0xec);
+        // (21ca974f-ba94-40c3-83d0-b7dc17c8d617): StatusBar item double-clicked
+        static public readonly Guid CM_StatusBar_DblClickItem_Event             = new Guid(0x21ca974f, 0xba94, 0x40c3, 0x83, 0xd0, 0xb7, 0xdc, 0x17, 0xc8, 0xd6, 0x17);
+        // (abae1e4a-778f-4975-98f8-6ae1530023c1): PropertyGridView label (entry's name) selected
+        static public readonly Guid CM_PropertyGridView_ClickLabel_Event = new Guid(0xabae1e4a, 0x778f, 0x4975, 0x98, 0xf8, 0x6a, 0xe1, 0x53, 0x00, 0x23, 0xc1);
+        // (c9a77ccd-bdcd-4ed5-98a9-21c8e05e0407): PropertyGridView label (entry's name) double-clicked
+        static public readonly Guid CM_PropertyGridView_DblClickLabel_Event = new Guid(0xc9a77ccd, 0xbdcd, 0x4ed5, 0x98, 0xa9, 0x21, 0xc8, 0xe0, 0x5e, 0x04, 0x07);
+        // (726ca14b-c692-470b-82f7-f789088e3fb3): PropertyGridView entry's value selected
+        static public readonly Guid CM_PropertyGridView_ClickValue_Event = new Guid(0x726ca14b, 0xc692, 0x470b, 0x82, 0xf7, 0xf7, 0x89, 0x08, 0x8e, 0x3f, 0xb3);
+        // (c5c12231-f983-4e2b-8d85-c2f2f04d3fd6): PropertyGridView entry's value double-clicked
+        static public readonly Guid CM_PropertyGridView_DblClickValue_Event = new Guid(0xc5c12231, 0xf983, 0x4e2b, 0x8d, 0x85, 0xc2, 0xf2, 0xf0, 0x4d, 0x3f, 0xd6);
+        // (2831349d-4787-4f78-850f-88702f1613dd): PropertyGridView entry expanded
+        static public readonly Guid CM_PropertyGridView_Expand_Event = new Guid(0x2831349d, 0x4787, 0x4f78, 0x85, 0x0f, 0x88, 0x70, 0x2f, 0x16, 0x13, 0xdd);
+        // (caa58784-343c-4538-86b5-45c1ba86fb56): TextEdit text changed
+        static public readonly Guid CM_TextEdit_SetText_Event = new Guid(0xcaa58784, 0x343c, 0x4538, 0x86, 0xb5, 0x45, 0xc1, 0xba, 0x86, 0xfb, 0x56);
+    }
+
+    /// <summary>
+    /// Contains list of standard control event data.
+    /// </summary>
+    internal sealed class ControlEventData
+    {
+        /// <summary>
+        /// Data keys that are attached to recorded events with SetData. Each key identifies one
+        /// value stored in an event.
+        /// </summary>
+        static public readonly Guid CM_CheckBox_Checked                 = new Guid(0x29349477, 0x304a, 0x4401, 0xa8, 0xe3, 0x9c, 0xd2, 0x51, 0xbb, 0xd2, 0x09);
+        static public readonly Guid CM_ToggleButton_Checked             = new Guid(0xf3fb7153, 0x1eb1, 0x437f, 0xa9, 0xa1, 0xad, 0x2e, 0x37, 0x88, 0x2c, 0xb4);
+        /// <summary>
+        /// Shares the CheckBox key, so a dropped state and a checked state are stored under the
+        /// same id.
+        /// </summary>
+        static public readonly Guid CM_DropDownButton_Dropped           = CM_CheckBox_Checked;
+        static public readonly Guid CM_ScrollBar_Position               = new Guid(0x6d7fb58b, 0xeabe, 0x446d, 0x9c, 0xcd, 0xa1, 0x9a, 0x9c, 0x97, 0xaa, 0x23);
+        /// <summary>
+        /// Shares the ScrollBar key, so a track bar position and a scroll bar position are stored
+        /// under the same id.
+        /// </summary>
+        static public readonly Guid CM_TrackBar_Position                = CM_ScrollBar_Position;
+        static public readonly Guid CM_DropDown_Dropped                 = new Guid(0xa8a067dc, 0x64d5, 0x44d8, 0xa4, 0x52, 0xf9, 0xf8, 0xe7, 0xbd, 0x13, 0x79);
+        static public readonly Guid CM_ComboBox_ItemName                = new Guid(0x3776b93a, 0xe84c, 0x4b68, 0x95, 0xa9, 0x5b, 0xca, 0xfb, 0xf8, 0xca, 0x07);
+        static public readonly Guid CM_RadioGroup_ItemName              = new Guid(0x5983c245, 0x57a9, 0x47c0, 0xa4, 0x29, 0xe7, 0x3a, 0x67, 0x0b, 0x75, 0xea);
+        static public readonly Guid CM_CheckedListBox_ItemName          = new Guid(0x00b4ccd7, 0xf6f3, 0x4c57, 0x99, 0x2e, 0xf1, 0x7c, 0xa0, 0x99, 0x09, 0x1e);
+        static public readonly Guid CM_CheckedListBox_ItemChecked       = new Guid(0x003d9b18, 0xb0e0, 0x4557, 0xa1, 0x1b, 0x27, 0x3b, 0xc8, 0x3c, 0x11, 0xc3);
+        static public readonly Guid CM_ListBox_ItemName                 = new Guid(0x41b61c09, 0x86d7, 0x4139, 0xb0, 0xf5, 0x56, 0xb3, 0x9a, 0x4b, 0x6d, 0x46);
+        static public readonly Guid CM_ListBox_ItemX                    = new Guid(0xcd8cc3e2, 0x0ec7, 0x41cd, 0x94, 0xdf, 0xc6, 0xa6, 0x8d, 0x79, 0xcf, 0x81);
+        static public readonly Guid CM_ListBox_ItemY                    = new Guid(0xb13d76f9, 0xa9e9, 0x49bf, 0x81, 0x7c, 0x9f, 0x00, 0xa9, 0x5b, 0x86, 0xa0);
+        static public readonly Guid CM_TabControl_TabName               = new Guid(0xd108d03f, 0x177e, 0x4a8c, 0x97, 0x69, 0x81, 0xba, 0x38, 0xbf, 0x2a, 0x53);
+        static public readonly Guid CM_TreeView_ItemName                = new Guid(0x4cbd9901, 0x4ecc, 0x4e50, 0xa7, 0xb6, 0xcd, 0x82, 0x29, 0x01, 0xe1, 0x0c);
+        static public readonly Guid CM_TreeView_ItemX                   = new Guid(0x47f4a83c, 0xb1f2, 0x486b, 0x94, 0x9b, 0xe6, 0x02, 0xc1, 0x7a, 0xb9, 0x6c);
+        static public readonly Guid CM_TreeView_ItemY                   = new Guid(0x33fd8ecc, 0xc3f2, 0x4350, 0xa4, 0xb9, 0xbc, 0x90, 0x46, 0x83, 0x05, 0xb3);
+        static public readonly Guid CM_TreeView_ItemExpanded           = new Guid(0x84de1da1, 0x47a6, 0x442c, 0x91, 0x3c, 0x91, 0x9c, 0x67, 0xed, 0x52, 0x79);
+        static public readonly Guid CM_GridView_RowName                 = new Guid(0x54774ae7, 0xa220, 0x4b0d, 0xba, 0xea, 0xa6, 0xeb, 0x32, 0x10, 0xf3, 0xdd);
+        static public readonly Guid CM_GridView_ColumnName              = new Guid(0x71fe21d6, 0xa0b4, 0x45f3, 0xbd, 0xa6, 0x68, 0x47, 0xaa, 0x86, 0xbd, 0x51);
+        static public readonly Guid CM_GridView_ItemX                   = new Guid(0xb833da30, 0x8834, 0x4852, 0x82, 0xd1, 0x8a, 0xfc, 0x2c, 0xf7, 0xbc, 0x87);
+        static public readonly Guid CM_GridView_ItemY                   = new Guid(0xb4c7f6d4, 0x1ce6, 0x4f0a, 0xb5, 0x72, 0x50, 0xc5, 0x5e, 0x53, 0x91, 0x09);
+        static public readonly Guid CM_GridView_ChildViews              = new Guid(0x13fe1f54, 0xb110, 0x4959, 0x8d, 0x7c, 0xae, 0x5b, 0xfe, 0xce, 0x19, 0xdd);
+        static public readonly Guid CM_Bar_ItemName                     = new Guid(0x93d5b211, 0xc32e, 0x4450, 0x99, 0xb9, 0x1a, 0xb3, 0x19, 0x71, 0x40, 0xe9);
+        static public readonly Guid CM_Bar_ItemX                        = new Guid(0x17e207d3, 0x0730, 0x429d, 0xbe, 0xb5, 0x38, 0xc3, 0xf7, 0xac, 0x42, 0xef);
+        static public readonly Guid CM_Bar_ItemY                        = new Guid(0x5fd649af, 0x2565, 0x4064, 0x85, 0x42, 0xdb, 0x27, 0x7f, 0x23, 0xd6, 0x43);
+        static public readonly Guid CM_Bar_ItemChecked                  = new Guid(0x87cfc066, 0xf68b, 0x4ca7, 0xaf, 0x4f, 0x27, 0x46, 0x8c, 0x9c, 0x37, 0xbd);
+        static public readonly Guid CM_ExplorerBar_ItemName             = new Guid(0x3218fa03, 0xe470, 0x4a33, 0x9c, 0xb2, 0x10, 0xe1, 0xff, 0x9d, 0xb8, 0x55);
+        static public readonly Guid CM_ExplorerBar_GroupName            = new Guid(0xee02e3e7, 0x09cf, 0x4582, 0xba, 0xa3, 0x28, 0xab, 0xcd, 0x85, 0x43, 0xc4);
+        static public readonly Guid CM_ExplorerBar_GroupExpanded        = new Guid(0xdac6b8e7, 0xe6f8, 0x4df9, 0xb8, 0xcb, 0x50, 0x90, 0x25, 0x57, 0xb8, 0x1c);
+        static public readonly Guid CM_StatusBar_ItemName               = new Guid(0xa8f82254, 0xfc3d, 0x4133, 0xaf, 0x9c, 0x55, 0x90, 0x3b, 0xba, 0x4a, 0xd8);
+        static public readonly Guid CM_StatusBar_ItemX                  = new Guid(0x059c06a9, 0x8089, 0x4a59, 0xa7, 0x7d, 0xce, 0x35, 0x66, 0xe8, 0x08, 0x91);
+        static public readonly Guid CM_StatusBar_ItemY                  = new Guid(0x05e82f71, 0x07eb, 0x4ec9, 0x9f, 0x22, 0x95, 0xc7, 0x34, 0x21, 0xf7, 0x94);
+        static public readonly Guid CM_PropertyGridView_Entries = new Guid(0xdbd76220, 0xbd77, 0x46ff, 0x83, 0xf1, 0x54, 0x4f, 0x7d, 0x10, 0x24, 0x39);
+        static public readonly Guid CM_PropertyGridView_ItemX = new Guid(0x345997ee, 0x9da2, 0x4616, 0xa4, 0xab, 0x8d, 0xc9, 0xdd, 0x3d, 0x18, 0xa3);
+        static public readonly Guid CM_PropertyGridView_ItemY = new Guid(0x7c83a3d4, 0xa1a9, 0x447e, 0xa5, 0xf4, 0x4a, 0x50, 0x87, 0xd8, 0x0a, 0x75);
+        static public readonly Guid CM_PropertyGridView_EntryExpanded = new Guid(0xaf146a18, 0x249a, 0x412a, 0xac, 0x6c, 0xb5, 0xc3, 0x9c, 0x27, 0x30, 0x7a);
+        static public readonly Guid CM_TextEdit_Text = new Guid(0x2460b861, 0x15da, 0x48fd, 0x9c, 0x13, 0x6f, 0x49, 0x7e, 0x96, 0x0b, 0x96);
+    }
+}

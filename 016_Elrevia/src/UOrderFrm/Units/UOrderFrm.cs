@@ -1,0 +1,82 @@
+using RTL = Elrevia.Delphi.RTL;
+
+namespace UOrderFrm.Units
+{
+    public sealed class UOrderFrm
+    {
+
+        /// <summary>
+        /// readonly fixes only the array reference; the three entries and each Name array can still
+        /// be overwritten in place.
+        /// </summary>
+        public static readonly Product[] Products;
+
+        /// <summary>
+        /// Null until Main assigns the form created by CreateForm.
+        /// </summary>
+        public static TOrderFrm OrderFrm;
+
+        /// <summary>
+        /// Products is assigned before any dependency static constructor runs. If UMain's
+        /// constructor is first entered from here, its call back into this type returns at once,
+        /// since this constructor is already running on the thread. UMain then finds the catalogue
+        /// complete, while OrderFrm stays null until Main sets it.
+        /// </summary>
+        static UOrderFrm()
+        {
+            // Product is a value type, so assigning each local into its array slot copies the
+            // fields; the Name array reference is shared, not copied.
+            Product d, f, i;
+            Product[] l = new Product[3];
+            ref Product p = ref l[0];
+            d.Name = new byte[21];
+            // Every Name array here is exactly 21 bytes long.
+            d.Name = new byte[] { ((byte)7), ((byte)77), ((byte)121), ((byte)77), ((byte)111), ((byte)110), ((byte)101), ((byte)121), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)72), ((byte)172), ((byte)109), ((byte)3), ((byte)108), ((byte)91), ((byte)109), ((byte)3), ((byte)8) };
+            d.Price = 100;
+            d.Discount = 8;
+            p = d;
+            ref Product r = ref l[1];
+            f.Name = new byte[21];
+            f.Name = new byte[] { ((byte)11), ((byte)70), ((byte)97), ((byte)109), ((byte)105), ((byte)108), ((byte)121), ((byte)65), ((byte)108), ((byte)98), ((byte)117), ((byte)109), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)252), ((byte)172), ((byte)109), ((byte)3), ((byte)108) };
+            f.Price = 80;
+            f.Discount = 15;
+            r = f;
+            ref Product s = ref l[2];
+            i.Name = new byte[21];
+            i.Name = new byte[] { ((byte)11), ((byte)83), ((byte)99), ((byte)114), ((byte)101), ((byte)101), ((byte)110), ((byte)83), ((byte)97), ((byte)118), ((byte)101), ((byte)114), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)176), ((byte)173), ((byte)109), ((byte)3), ((byte)108) };
+            i.Price = 20;
+            i.Discount = 10;
+            s = i;
+            Products = l;
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Delphi.Units.System).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Windows).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Messages).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.SysUtils).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Classes).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Graphics).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Controls).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Forms).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Dialogs).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.StdCtrls).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Mask).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.ExtCtrls).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.ComCtrls).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(UMain.Units.UMain).TypeHandle);
+            System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Menus).TypeHandle);
+            InitializeUnit();
+        }
+
+        public static void InitializeUnit()
+        {
+        }
+
+        private class TypeReferences
+        {
+            private Product Product;
+
+            private TDateParser TDateParser;
+
+            private TOrderFrm TOrderFrm;
+        }
+    }
+}
