@@ -87,7 +87,7 @@ Public Class NumTestClass
     End Sub
 
     Public Sub Multiply(ByVal Multiplier As Integer)
-        ANumber = Multiplier
+        ANumber = ANumber * Multiplier
     End Sub
 
     Public Sub ShowNum()
