@@ -7,7 +7,7 @@ dotnet build FensaRex.slnx -nologo -v q -clp:ErrorsOnly
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 mkdir -p out
 status=0
-xvfb-run -a mono "$RUNNER" $(ls tests/*/bin/Debug/*.Tests.dll) -noappdomain -parallel none -xml out/tests.xml || status=$?
+xvfb-run -a mono "$RUNNER" $(ls tests/*/bin/Debug/*.Tests.dll tests/*/bin/Debug/*.Tests.exe 2>/dev/null) -noappdomain -parallel none -xml out/tests.xml || status=$?
 python3 - <<'PY'
 import xml.etree.ElementTree as ET
 r = ET.parse("out/tests.xml").getroot().findall("assembly")
