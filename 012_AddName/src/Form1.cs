@@ -413,8 +413,8 @@ namespace AddName
                 {
                     // Releases this side's references to the wrappers even if AddName throws;
                     // TestComplete keeps its own references to the registered objects.
-                    if(localObjectVar != null) Marshal.ReleaseComObject(localObjectVar);
-                    if(globalObjectVar != null) Marshal.ReleaseComObject(globalObjectVar);
+                    if(localObjectVar != null && Marshal.IsComObject(localObjectVar)) Marshal.ReleaseComObject(localObjectVar);
+                    if(globalObjectVar != null && Marshal.IsComObject(globalObjectVar)) Marshal.ReleaseComObject(globalObjectVar);
                 }
             }
             // Re-enabled whether or not the project opened, so the methods can still be called and

@@ -63,7 +63,7 @@ Public Class TestLogTests
         Dim timer As New Timer() With {.Interval = 200}
         AddHandler timer.Tick, Sub()
                                    For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
-                                       If f IsNot form Then dialogs.Add(f.GetType().Name) : f.Close()
+                                       If f.Modal Then dialogs.Add(f.GetType().Name) : f.Close()
                                    Next
                                End Sub
         timer.Start()
