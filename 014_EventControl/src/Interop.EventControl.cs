@@ -384,9 +384,45 @@ namespace EventControl
 
         public void Dispose()
         {
-            this.Finalize();
+            this.Release();
             GC.SuppressFinalize(this);
         }
+
+        ~ItcControlEvents_EventProvider()
+        {
+            this.Release();
+        }
+
+        /// <summary>
+        /// Unadvises every helper and releases the connection point; a failure on the way is
+        /// ignored, as a finalizer must not throw.
+        /// </summary>
+        private void Release()
+        {
+            lock (this)
+            {
+                try
+                {
+                    if (this.m_ConnectionPoint != null)
+                    {
+                        foreach (ItcControlEvents_SinkHelper helper in this.m_aEventSinkHelpers)
+                            this.m_ConnectionPoint.Unadvise(helper.m_dwCookie);
+                        System.Runtime.InteropServices.Marshal.ReleaseComObject(this.m_ConnectionPoint);
+                        this.m_ConnectionPoint = null;
+                        this.m_aEventSinkHelpers = null;
+                    }
+                }
+                catch (Exception)
+                {
+                }
+            }
+        }
+
+        event ItcControlEvents_OnLogErrorEventHandler ItcControlEvents_Event.OnLogError { add { add_OnLogError(value); } remove { remove_OnLogError(value); } }
+        event ItcControlEvents_OnLogMessageEventHandler ItcControlEvents_Event.OnLogMessage { add { add_OnLogMessage(value); } remove { remove_OnLogMessage(value); } }
+        event ItcControlEvents_OnUnexpectedWindowEventHandler ItcControlEvents_Event.OnUnexpectedWindow { add { add_OnUnexpectedWindow(value); } remove { remove_OnUnexpectedWindow(value); } }
+        event ItcControlEvents_OnValidateEventHandler ItcControlEvents_Event.OnValidate { add { add_OnValidate(value); } remove { remove_OnValidate(value); } }
+        event ItcControlEvents_OnStopTestEventHandler ItcControlEvents_Event.OnStopTest { add { add_OnStopTest(value); } remove { remove_OnStopTest(value); } }
     }
 
     /// <summary>
@@ -413,7 +449,58 @@ namespace EventControl
         public virtual extern void AttachToTestComplete();
         [DispId(0x101), MethodImpl(MethodImplOptions.InternalCall, MethodCodeType=MethodCodeType.Runtime)]
         public virtual extern void DetachFromTestComplete();
+
+        public virtual extern event ItcControlEvents_OnLogErrorEventHandler OnLogError;
+        public virtual extern event ItcControlEvents_OnLogMessageEventHandler OnLogMessage;
+        public virtual extern event ItcControlEvents_OnUnexpectedWindowEventHandler OnUnexpectedWindow;
+        public virtual extern event ItcControlEvents_OnValidateEventHandler OnValidate;
+        public virtual extern event ItcControlEvents_OnStopTestEventHandler OnStopTest;
     }
+
+    /// <summary>
+    /// The event interface of the control; its IID is the one the event provider looks up.
+    /// </summary>
+    [ComImport, Guid("0FA83924-5C81-44E8-9D0B-A7010EF2B21A"), InterfaceType(ComInterfaceType.InterfaceIsIDispatch), TypeLibType(TypeLibTypeFlags.FDispatchable)]
+    public interface ItcControlEvents
+    {
+        [DispId(1)]
+        void OnLogError([In, MarshalAs(UnmanagedType.Struct)] object a);
+        [DispId(2)]
+        void OnLogMessage([In, MarshalAs(UnmanagedType.Struct)] object a);
+        [DispId(3)]
+        void OnUnexpectedWindow([In, MarshalAs(UnmanagedType.Struct)] object a, [In, MarshalAs(UnmanagedType.Struct)] object b);
+        [DispId(4)]
+        void OnValidate([In, MarshalAs(UnmanagedType.Struct)] object a, [In, MarshalAs(UnmanagedType.Struct)] object b);
+        [DispId(5)]
+        void OnStopTest();
+    }
+
+    [ComVisible(false), ComEventInterface(typeof(ItcControlEvents), typeof(ItcControlEvents_EventProvider))]
+    public interface ItcControlEvents_Event
+    {
+        event ItcControlEvents_OnLogErrorEventHandler OnLogError;
+        event ItcControlEvents_OnLogMessageEventHandler OnLogMessage;
+        event ItcControlEvents_OnUnexpectedWindowEventHandler OnUnexpectedWindow;
+        event ItcControlEvents_OnValidateEventHandler OnValidate;
+        event ItcControlEvents_OnStopTestEventHandler OnStopTest;
+    }
+
+    /// <summary>
+    /// The coclass interface: the control's methods and its events.
+    /// </summary>
+    [ComImport, Guid("A0BFFAFA-B4DE-4AF5-AC2C-EA8200D9AA20"), CoClass(typeof(EventControlClass))]
+    public interface EventControl : ItcEventControl, ItcControlEvents_Event
+    {
+    }
+
+    [ComVisible(false)]
+    public delegate void ItcControlEvents_OnLogErrorEventHandler(object a);
+    [ComVisible(false)]
+    public delegate void ItcControlEvents_OnLogMessageEventHandler(object a);
+    [ComVisible(false)]
+    public delegate void ItcControlEvents_OnUnexpectedWindowEventHandler(object a, object b);
+    [ComVisible(false)]
+    public delegate void ItcControlEvents_OnValidateEventHandler(object a, object b);
 
     /// <summary>
     /// Not exposed to COM: it exists only for the .NET side of the OnStopTest event.
