@@ -30,12 +30,12 @@ namespace Orders
 		bool DoSave()
 		{
 			string FileName = CurApplication.DocumentFileName;
-			// A null or empty name means no target file yet, so saving falls through to the Save
-			// As dialog.
+			// A null or empty name, or the "Untitled" of a new document, means no target file yet,
+			// so saving falls through to the Save As dialog.
 			if (FileName == null)
 				FileName = "";
 				
-			if (FileName == "")
+			if (FileName == "" || FileName == "Untitled")
 				return DoSaveAs();
 				
 			if (Orders.SaveToFile(FileName))
