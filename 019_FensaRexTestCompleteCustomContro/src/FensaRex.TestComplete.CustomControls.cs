@@ -76,7 +76,8 @@ public class BaseActionsProvider
 			DetachFromControl();
 		}
 		if (__parametersProvider != null) {
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(__parametersProvider);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(__parametersProvider))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(__parametersProvider);
 			__parametersProvider = null;
 		}
 	}
@@ -180,12 +181,14 @@ public class BaseRecordingProvider
 			isControlAccepted = false;
 		}
 		if (__eventSource != null) {
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(__eventSource);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(__eventSource))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(__eventSource);
 			__eventSource = null;
 		}
 		__control = null;
 		if (__parametersProvider != null) {
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(__parametersProvider);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(__parametersProvider))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(__parametersProvider);
 			__parametersProvider = null;
 		}
 	}
@@ -394,7 +397,8 @@ internal sealed class LogProvider : ILogProvider
 	private void DisposeLogProvider()
 	{
 		if (tcLogProvider != null) {
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(tcLogProvider);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(tcLogProvider))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(tcLogProvider);
 			tcLogProvider = null;
 		}
 	}
@@ -467,32 +471,32 @@ internal class LogProviderProxy : ILogProvider
 
 internal sealed class RecordingEventType
 {
-	public static readonly Guid CC_SetPropertyEvent;
-	public static readonly Guid CC_CallMethodEvent;
-	public static readonly Guid CC_FilterEvent;
+	public static readonly Guid CC_SetPropertyEvent = new Guid("4D3A6C10-8E2B-4F7A-9B51-2C6E0A1D7F01");
+	public static readonly Guid CC_CallMethodEvent = new Guid("4D3A6C11-8E2B-4F7A-9B51-2C6E0A1D7F01");
+	public static readonly Guid CC_FilterEvent = new Guid("4D3A6C12-8E2B-4F7A-9B51-2C6E0A1D7F01");
 };
 
 internal sealed class RecordingEventDataType
 {
 	// Custom control actions data types
-	public static readonly Guid CC_MemberName;
-	public static readonly Guid CC_PropertyValue;
-	public static readonly Guid CC_Argument0;
-	public static readonly Guid CC_Argument1;
-	public static readonly Guid CC_Argument2;
-	public static readonly Guid CC_Argument3;
-	public static readonly Guid CC_Argument4;
-	public static readonly Guid CC_Argument5;
+	public static readonly Guid CC_MemberName = new Guid("7B1E2F30-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_PropertyValue = new Guid("7B1E2F31-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_Argument0 = new Guid("7B1E2F40-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_Argument1 = new Guid("7B1E2F41-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_Argument2 = new Guid("7B1E2F42-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_Argument3 = new Guid("7B1E2F43-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_Argument4 = new Guid("7B1E2F44-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_Argument5 = new Guid("7B1E2F45-5C4D-4A6B-8E9F-0A1B2C3D4E50");
 
 	// Filter actions data types
-	public static readonly Guid CC_FilterKeysCount;
-	public static readonly Guid CC_FilteredClickCount;
-	public static readonly Guid CC_FilteredClickButtons;
-	public static readonly Guid CC_FilteredDblClickCount;
-	public static readonly Guid CC_FilteredDblClickButtons;
-	public static readonly Guid CC_FilteredDragCount;
-	public static readonly Guid CC_FilteredDragButtons;
-	public static readonly Guid CC_FilteredWheelCount;
+	public static readonly Guid CC_FilterKeysCount = new Guid("7B1E2F60-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredClickCount = new Guid("7B1E2F61-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredClickButtons = new Guid("7B1E2F62-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredDblClickCount = new Guid("7B1E2F63-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredDblClickButtons = new Guid("7B1E2F64-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredDragCount = new Guid("7B1E2F65-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredDragButtons = new Guid("7B1E2F66-5C4D-4A6B-8E9F-0A1B2C3D4E50");
+	public static readonly Guid CC_FilteredWheelCount = new Guid("7B1E2F67-5C4D-4A6B-8E9F-0A1B2C3D4E50");
 	
 	
 	/// <summary>
@@ -548,7 +552,8 @@ internal sealed class RecordingEvent : IRecordingEvent, IRecordingEventInternal
 	public void DisposeRecordingEvent()
 	{
 		if (tcEvent != null) {
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(tcEvent);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(tcEvent))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(tcEvent);
 			tcEvent = null;
 		}
 	}
@@ -599,7 +604,8 @@ internal sealed class StdActionsProvider : IStdActionsProvider
 	private void DisposeStdActionsProvider()
 	{
 		if (tcStdActionsProvider != null) {
-			System.Runtime.InteropServices.Marshal.ReleaseComObject(tcStdActionsProvider);
+			if (System.Runtime.InteropServices.Marshal.IsComObject(tcStdActionsProvider))
+				System.Runtime.InteropServices.Marshal.ReleaseComObject(tcStdActionsProvider);
 			tcStdActionsProvider = null;
 		}
 	}

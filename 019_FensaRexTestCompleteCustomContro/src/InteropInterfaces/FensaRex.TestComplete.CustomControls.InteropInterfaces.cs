@@ -55,4 +55,29 @@ public interface ItcCustomControlsStdActionsProvider
 	void MouseWheel([In] int delta, [In] int shiftKey);
 }
 
+[ComImport, 
+ SuppressUnmanagedCodeSecurityAttribute, 
+ InterfaceType(ComInterfaceType.InterfaceIsIDispatch), 
+ Guid("5E0C8B52-3F71-4D2A-A6E4-91B07C2D3F18")]
+public interface ItcCustomControlRecordingEvent
+{
+	void SetData([In, MarshalAs(UnmanagedType.BStr)] string Key, [In, MarshalAs(UnmanagedType.Struct)] Object Value);
+	bool GetData([In, MarshalAs(UnmanagedType.BStr)] string Key, [MarshalAs(UnmanagedType.Struct)] out Object Value);
+}
+
+/// <summary>
+/// Priorities are passed as the raw integer values of LogMessagePriority.
+/// </summary>
+[ComImport, 
+ SuppressUnmanagedCodeSecurityAttribute, 
+ InterfaceType(ComInterfaceType.InterfaceIsIDispatch), 
+ Guid("6A9D4E13-0B27-4C85-B3F6-2E8A51C70D94")]
+public interface ItcCustomControlsLogProvider
+{
+	void Event([In, MarshalAs(UnmanagedType.BStr)] string message, [In, MarshalAs(UnmanagedType.BStr)] string description, [In] int priority);
+	void Message([In, MarshalAs(UnmanagedType.BStr)] string message, [In, MarshalAs(UnmanagedType.BStr)] string description, [In] int priority);
+	void Warning([In, MarshalAs(UnmanagedType.BStr)] string message, [In, MarshalAs(UnmanagedType.BStr)] string description, [In] int priority);
+	void Error([In, MarshalAs(UnmanagedType.BStr)] string message, [In, MarshalAs(UnmanagedType.BStr)] string description, [In] int priority);
+}
+
 } // namespace FensaRex.TestComplete.CustomControls.InteropInterfaces

@@ -1,0 +1,99 @@
+// Does the test tool's part for recording and actions providers: creates a real control, creates
+// the provider by its parameterless constructor, initializes it the way the host does, changes the
+// control and prints what was recorded, then disposes it.
+//   mono RecordingHostExample.exe [scenario ...]   (no scenario: all of them)
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Windows.Forms;
+using FensaRex.TestComplete.CustomControls;
+using FensaRex.TestComplete.RecordingHost;
+using MicrosoftSupport = FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport;
+
+public static class Scenarios
+{
+    /// <summary>Attaches the provider to the control, changes the control and disposes the provider.</summary>
+    static void Record<TControl>(Host host, BaseRecordingProvider provider, TControl control, params Action<TControl>[] changes)
+    {
+        if (host.AttachRecording(provider, control))
+        {
+            foreach (var change in changes) change(control);
+            host.DisposeRecording(provider);
+        }
+    }
+
+    public static readonly Dictionary<string, Action<Host>> All = new Dictionary<string, Action<Host>>
+    {
+        ["CheckBox"] = host =>
+        {
+            Record(host, new MicrosoftSupport.CheckBoxRecordingProvider(), new CheckBox { ThreeState = true },
+                c => c.CheckState = CheckState.Checked, c => c.CheckState = CheckState.Indeterminate, c => c.CheckState = CheckState.Unchecked);
+            Record(host, new MicrosoftSupport.CheckBoxRecordingProvider(), new RadioButton());
+        },
+        ["NumericUpDown"] = host => Record(host, new MicrosoftSupport.NumericUpDownRecordingProvider(), new NumericUpDown(), c => c.Value = 42),
+        ["DomainUpDown"] = host => Record(host, new MicrosoftSupport.DomainUpDownRecordingProvider(), new DomainUpDown { Items = { "Red", "Green" } }, c => c.SelectedIndex = 1),
+        ["RadioButtonActions"] = host =>
+        {
+            var radio = new RadioButton();
+            var provider = new MicrosoftSupport.RadioButtonActionsProvider();
+            host.AttachActions(provider, radio);
+            Console.WriteLine("wChecked = " + host.GetMember(provider, "wChecked"));
+            host.SetMember(provider, "wChecked", true);
+            Console.WriteLine("wChecked = " + host.GetMember(provider, "wChecked") + ", RadioButton.Checked = " + radio.Checked);
+            host.DisposeActions(provider);
+        },
+        ["Sdk"] = host =>
+        {
+            var provider = new SampleRecordingProvider();
+            host.AttachRecording(provider, new Button());
+            provider.RecordAll();
+            host.Recording = false;
+            Console.WriteLine("RecordMethodCall while not recording: " + provider.RecordMethodCall("Open"));
+            host.Recording = true;
+            host.DisposeRecording(provider);
+            var actions = new SampleActionsProvider();
+            host.AttachActions(actions, new Button());
+            actions.Act();
+            host.DisposeActions(actions);
+        },
+    };
+
+    public static void Main(string[] args)
+    {
+        var host = new Host();
+        foreach (string name in args.Length > 0 ? args : All.Keys.ToArray())
+        {
+            Console.WriteLine("== " + name);
+            All[name](host);
+        }
+    }
+}
+
+/// <summary>A provider author's calls into the SDK that no shipped provider makes.</summary>
+public class SampleRecordingProvider : BaseRecordingProvider
+{
+    public void RecordAll()
+    {
+        RecordMethodCall("Open", "file.txt", 3);
+        RecordPropertySet("Caption", "Hello", 2);
+        FilterStdClicks(MouseButton.mbLeft, 1);
+        FilterStdDblClicks(MouseButton.mbRight, 2);
+        FilterStdDrags(MouseButton.mbMiddle, 3);
+        FilterStdKeys(4);
+        FilterStdMouseWheel(5);
+        Console.WriteLine("GetParameter(Mode) = " + GetParameter("Mode"));
+    }
+}
+
+public class SampleActionsProvider : BaseActionsProvider
+{
+    public void Act()
+    {
+        Log.Message("Clicked", "the sample action", LogMessagePriority.pmHigher);
+        Log.Error("Failed", "", LogMessagePriority.pmLowest);
+        StdActions.Click(10, 20, MouseButton.mbLeft, ShiftKey.skShift | ShiftKey.skCtrl);
+        StdActions.Drag(1, 2, 30, 40, MouseButton.mbRight, ShiftKey.skNoShift);
+        StdActions.Keys("abc[Enter]");
+        StdActions.MouseWheel(-3, ShiftKey.skAlt);
+    }
+}
