@@ -8,6 +8,9 @@ using System.Linq;
 using System.Windows.Forms;
 using FensaRex.TestComplete.CustomControls;
 using FensaRex.TestComplete.RecordingHost;
+using DevExpress.XtraEditors;
+using DevExpress.XtraEditors.Controls;
+using DevExpressSupport = FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport;
 using MicrosoftSupport = FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport;
 
 public static class Scenarios
@@ -55,6 +58,41 @@ public static class Scenarios
             host.AttachActions(actions, new Button());
             actions.Act();
             host.DisposeActions(actions);
+        },
+        ["DevExpress.CheckEdit"] = host => Record(host, new DevExpressSupport.CheckEditRecordingProvider(), new CheckEdit(),
+            c => c.CheckState = CheckState.Checked, c => c.CheckState = CheckState.Indeterminate),
+        ["DevExpress.CheckedListBoxControl"] = host => Record(host, new DevExpressSupport.CheckedListBoxControlRecordingProvider(), new CheckedListBoxControl(),
+            c => c.SetItemCheckState(2, CheckState.Checked), c => c.SetItemCheckState(2, CheckState.Unchecked)),
+        ["DevExpress.PopupBaseEdit"] = host => Record(host, new DevExpressSupport.PopupBaseEditRecordingProvider(), new DateEdit(),
+            c => c.ShowPopup(), c => c.ClosePopup(PopupCloseMode.Cancel), c => c.ShowPopup(), c => c.ClosePopup(PopupCloseMode.ButtonClick)),
+        ["DevExpress.DateEdit"] = host => Record(host, new DevExpressSupport.DateEditRecordingProvider(), new DateEdit(), c => c.DateTime = new DateTime(2026, 12, 24)),
+        ["DevExpress.SpinEdit"] = host => Record(host, new DevExpressSupport.SpinEditRecordingProvider(), new SpinEdit(), c => c.Value = 12.5m),
+        ["DevExpress.TimeEdit"] = host => Record(host, new DevExpressSupport.TimeEditRecordingProvider(), new TimeEdit(), c => c.Time = new DateTime(2026, 1, 1, 9, 30, 0)),
+        ["DevExpress.TrackBarControl"] = host => Record(host, new DevExpressSupport.TrackBarControlRecordingProvider(), new TrackBarControl(), c => c.Value = 7),
+        ["DevExpress.ScrollBar"] = host => Record(host, new DevExpressSupport.BaseScrollBarRecordingProvider(), new ScrollBarBase(), c => c.Value = 30),
+        ["DevExpress.NavBar"] = host =>
+        {
+            var navBar = new DevExpress.XtraNavBar.NavBarControl();
+            var mail = navBar.Add("Mail");
+            var calendar = navBar.Add("Calendar");
+            Record(host, new DevExpressSupport.XtraNavBarControlRecordingProvider(), navBar,
+                c => calendar.Expanded = true, c => calendar.Expanded = false, c => c.ActiveGroup = mail,
+                c => c.OptionsNavPane.NavPaneState = DevExpress.XtraNavBar.NavPaneState.Collapsed,
+                c => c.OptionsNavPane.NavPaneState = DevExpress.XtraNavBar.NavPaneState.Expanded);
+        },
+        ["DevExpress.XtraTab"] = host =>
+        {
+            var tabs = new DevExpress.XtraTab.XtraTabControl();
+            foreach (string caption in new[] { "General", "Advanced", "Advanced" })
+                tabs.TabPages.Add(new DevExpress.XtraTab.XtraTabPage { Text = caption });
+            Record(host, new DevExpressSupport.XtraTabControlRecordingProvider(), tabs, c => c.SelectedTabPage = c.TabPages[0], c => c.SelectedTabPage = c.TabPages[2]);
+        },
+        ["DevExpress.XtraTreeList"] = host =>
+        {
+            var tree = new DevExpress.XtraTreeList.TreeList();
+            var root = tree.AppendNode(null, -1);
+            tree.AppendNode(null, root.Id);
+            Record(host, new DevExpressSupport.XtraTreeListRecordingProvider(), tree, c => root.Expanded = true, c => root.Expanded = false);
         },
     };
 

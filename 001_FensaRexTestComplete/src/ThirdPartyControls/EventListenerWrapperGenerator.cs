@@ -84,6 +84,12 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                  */
                 return;
             }
+            // A handler registered for several events of one arguments type gets one method:
+            // two of the same name and signature make Mono's CreateDelegate ambiguous.
+            if ( !m_defined_methods.Add( read_delegate.Method.Name + "(" + event_args_type.FullName + ")" ) )
+            {
+                return;
+            }
             // create callback delegate here
             Type[] RP_type_and_EventArgs = { typeof( Object ), event_args_type };
             // The proxy method takes the handler's name; handlers with the same name share one
@@ -172,6 +178,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
             return Delegate.CreateDelegate( event_handler_type, listener, read_delegate.Method.Name );
         }
 
+        private readonly System.Collections.Generic.HashSet<string> m_defined_methods = new System.Collections.Generic.HashSet<string>();
         private TypeBuilder m_type_builder;
         private FieldBuilder m_record_provider_field;
         private Type m_event_listener_type;
