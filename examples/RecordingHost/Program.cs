@@ -11,6 +11,8 @@ using FensaRex.TestComplete.RecordingHost;
 using DevExpress.XtraEditors;
 using DevExpress.XtraEditors.Controls;
 using DevExpressSupport = FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport;
+using Syncfusion.Windows.Forms.Tools;
+using SyncfusionSupport = FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport;
 using MicrosoftSupport = FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport;
 
 public static class Scenarios
@@ -93,6 +95,33 @@ public static class Scenarios
             var root = tree.AppendNode(null, -1);
             tree.AppendNode(null, root.Id);
             Record(host, new DevExpressSupport.XtraTreeListRecordingProvider(), tree, c => root.Expanded = true, c => root.Expanded = false);
+        },
+        ["Syncfusion.CheckBoxAdv"] = host => Record(host, new SyncfusionSupport.CheckBoxAdvRecordingProvider(), new CheckBoxAdv(),
+            c => c.CheckState = CheckState.Checked, c => c.CheckState = CheckState.Indeterminate, c => c.CheckState = CheckState.Unchecked),
+        ["Syncfusion.ComboBoxBase"] = host => Record(host, new SyncfusionSupport.ComboBoxBaseRecordingProvider(), new ComboBoxBase(), c => c.DroppedDown = true, c => c.DroppedDown = false),
+        ["Syncfusion.ComboDropDown"] = host => Record(host, new SyncfusionSupport.ComboDropDownRecordingProvider(), new ComboDropDown(), c => c.DroppedDown = true, c => c.DroppedDown = false),
+        ["Syncfusion.ScrollBarCustomDraw"] = host => Record(host, new SyncfusionSupport.ScrollBarCustomDrawRecordingProvider(), new Syncfusion.Windows.Forms.ScrollBarCustomDraw(), c => c.Value = 15),
+        ["Syncfusion.TrackBarEx"] = host => Record(host, new SyncfusionSupport.TrackBarExRecordingProvider(), new TrackBarEx(), c => c.Value = 4),
+        ["Syncfusion.TabControlAdv"] = host =>
+        {
+            var tabs = new TabControlAdv();
+            foreach (string caption in new[] { "One", "Two", "Three" })
+                tabs.TabPages.Add(new TabPageAdv { Text = caption });
+            Record(host, new SyncfusionSupport.TabControlAdvRecordingProvider(), tabs, c => ((TabPageAdv)c.TabPages[1]).Close());
+        },
+        ["Syncfusion.TreeViewAdv"] = host =>
+        {
+            var tree = new TreeViewAdv { PathSeparator = "/" };
+            var child = tree.Add("Root").Add("Child");
+            Record(host, new SyncfusionSupport.TreeViewAdvRecordingProvider(), tree, c => child.Expanded = true, c => child.Expanded = false);
+        },
+        ["Syncfusion.XPToolBar"] = host =>
+        {
+            var toolBar = new Syncfusion.Windows.Forms.Tools.XPMenus.XPToolBar();
+            var bold = new Syncfusion.Windows.Forms.Tools.XPMenus.BarItem { Text = "Bold" };
+            var more = new Syncfusion.Windows.Forms.Tools.XPMenus.DropDownBarItem { Text = "More" };
+            toolBar.Bar.Items.AddRange(new object[] { bold, more });
+            Record(host, new SyncfusionSupport.XPToolBarBarItemRecordingProvider(), toolBar, c => bold.Checked = true, c => more.Checked = true, c => bold.Checked = false);
         },
     };
 

@@ -2,47 +2,46 @@ using System;
 
 namespace FensaRex.TestComplete.ControlsSupport {
     /// <summary>
-    /// Data keys passed to SetData for recorded steps. As with ControlEventType, no initializer
-    /// appears here; without one, every key equals Guid.Empty and all keys collide.
+    /// Data keys passed to SetData for recorded steps; some keys are aliases of others.
     /// </summary>
     internal sealed class ControlEventData {
-        public static readonly Guid CM_CheckBox_Checked;
-        public static readonly Guid CM_ToggleButton_Checked;
-        public static readonly Guid CM_DropDownButton_Dropped;
-        public static readonly Guid CM_ScrollBar_Position;
-        public static readonly Guid CM_TrackBar_Position;
-        public static readonly Guid CM_DropDown_Dropped;
-        public static readonly Guid CM_ComboBox_ItemName;
-        public static readonly Guid CM_RadioGroup_ItemName;
-        public static readonly Guid CM_CheckedListBox_ItemName;
-        public static readonly Guid CM_CheckedListBox_ItemChecked;
-        public static readonly Guid CM_ListBox_ItemName;
-        public static readonly Guid CM_ListBox_ItemX;
-        public static readonly Guid CM_ListBox_ItemY;
-        public static readonly Guid CM_TabControl_TabName;
-        public static readonly Guid CM_TreeView_ItemName;
-        public static readonly Guid CM_TreeView_ItemX;
-        public static readonly Guid CM_TreeView_ItemY;
-        public static readonly Guid CM_TreeView_ItemExpanded;
-        public static readonly Guid CM_GridView_RowName;
-        public static readonly Guid CM_GridView_ColumnName;
-        public static readonly Guid CM_GridView_ItemX;
-        public static readonly Guid CM_GridView_ItemY;
-        public static readonly Guid CM_GridView_ChildViews;
-        public static readonly Guid CM_Bar_ItemName;
-        public static readonly Guid CM_Bar_ItemX;
-        public static readonly Guid CM_Bar_ItemY;
-        public static readonly Guid CM_Bar_ItemChecked;
-        public static readonly Guid CM_ExplorerBar_ItemName;
-        public static readonly Guid CM_ExplorerBar_GroupName;
-        public static readonly Guid CM_ExplorerBar_GroupExpanded;
-        public static readonly Guid CM_StatusBar_ItemName;
-        public static readonly Guid CM_StatusBar_ItemX;
-        public static readonly Guid CM_StatusBar_ItemY;
-        public static readonly Guid CM_PropertyGridView_Entries;
-        public static readonly Guid CM_PropertyGridView_ItemX;
-        public static readonly Guid CM_PropertyGridView_ItemY;
-        public static readonly Guid CM_PropertyGridView_EntryExpanded;
-        public static readonly Guid CM_TextEdit_Text;
+        public static readonly Guid CM_CheckBox_Checked = new Guid(0x29349477, 0x304a, 0x4401, 0xa8, 0xe3, 0x9c, 0xd2, 0x51, 0xbb, 0xd2, 0x09);
+        public static readonly Guid CM_ToggleButton_Checked = new Guid(0xf3fb7153, 0x1eb1, 0x437f, 0xa9, 0xa1, 0xad, 0x2e, 0x37, 0x88, 0x2c, 0xb4);
+        public static readonly Guid CM_DropDownButton_Dropped = CM_CheckBox_Checked;
+        public static readonly Guid CM_ScrollBar_Position = new Guid(0x6d7fb58b, 0xeabe, 0x446d, 0x9c, 0xcd, 0xa1, 0x9a, 0x9c, 0x97, 0xaa, 0x23);
+        public static readonly Guid CM_TrackBar_Position = CM_ScrollBar_Position;
+        public static readonly Guid CM_DropDown_Dropped = new Guid(0xa8a067dc, 0x64d5, 0x44d8, 0xa4, 0x52, 0xf9, 0xf8, 0xe7, 0xbd, 0x13, 0x79);
+        public static readonly Guid CM_ComboBox_ItemName = new Guid(0x3776b93a, 0xe84c, 0x4b68, 0x95, 0xa9, 0x5b, 0xca, 0xfb, 0xf8, 0xca, 0x07);
+        public static readonly Guid CM_RadioGroup_ItemName = new Guid(0x5983c245, 0x57a9, 0x47c0, 0xa4, 0x29, 0xe7, 0x3a, 0x67, 0x0b, 0x75, 0xea);
+        public static readonly Guid CM_CheckedListBox_ItemName = new Guid(0x00b4ccd7, 0xf6f3, 0x4c57, 0x99, 0x2e, 0xf1, 0x7c, 0xa0, 0x99, 0x09, 0x1e);
+        public static readonly Guid CM_CheckedListBox_ItemChecked = new Guid(0x003d9b18, 0xb0e0, 0x4557, 0xa1, 0x1b, 0x27, 0x3b, 0xc8, 0x3c, 0x11, 0xc3);
+        public static readonly Guid CM_ListBox_ItemName = new Guid(0x41b61c09, 0x86d7, 0x4139, 0xb0, 0xf5, 0x56, 0xb3, 0x9a, 0x4b, 0x6d, 0x46);
+        public static readonly Guid CM_ListBox_ItemX = new Guid(0xcd8cc3e2, 0x0ec7, 0x41cd, 0x94, 0xdf, 0xc6, 0xa6, 0x8d, 0x79, 0xcf, 0x81);
+        public static readonly Guid CM_ListBox_ItemY = new Guid(0xb13d76f9, 0xa9e9, 0x49bf, 0x81, 0x7c, 0x9f, 0x00, 0xa9, 0x5b, 0x86, 0xa0);
+        public static readonly Guid CM_TabControl_TabName = new Guid(0xd108d03f, 0x177e, 0x4a8c, 0x97, 0x69, 0x81, 0xba, 0x38, 0xbf, 0x2a, 0x53);
+        public static readonly Guid CM_TreeView_ItemName = new Guid(0x4cbd9901, 0x4ecc, 0x4e50, 0xa7, 0xb6, 0xcd, 0x82, 0x29, 0x01, 0xe1, 0x0c);
+        public static readonly Guid CM_TreeView_ItemX = new Guid(0x47f4a83c, 0xb1f2, 0x486b, 0x94, 0x9b, 0xe6, 0x02, 0xc1, 0x7a, 0xb9, 0x6c);
+        public static readonly Guid CM_TreeView_ItemY = new Guid(0x33fd8ecc, 0xc3f2, 0x4350, 0xa4, 0xb9, 0xbc, 0x90, 0x46, 0x83, 0x05, 0xb3);
+        public static readonly Guid CM_TreeView_ItemExpanded = new Guid(0x84de1da1, 0x47a6, 0x442c, 0x91, 0x3c, 0x91, 0x9c, 0x67, 0xed, 0x52, 0x79);
+        public static readonly Guid CM_GridView_RowName = new Guid(0x54774ae7, 0xa220, 0x4b0d, 0xba, 0xea, 0xa6, 0xeb, 0x32, 0x10, 0xf3, 0xdd);
+        public static readonly Guid CM_GridView_ColumnName = new Guid(0x71fe21d6, 0xa0b4, 0x45f3, 0xbd, 0xa6, 0x68, 0x47, 0xaa, 0x86, 0xbd, 0x51);
+        public static readonly Guid CM_GridView_ItemX = new Guid(0xb833da30, 0x8834, 0x4852, 0x82, 0xd1, 0x8a, 0xfc, 0x2c, 0xf7, 0xbc, 0x87);
+        public static readonly Guid CM_GridView_ItemY = new Guid(0xb4c7f6d4, 0x1ce6, 0x4f0a, 0xb5, 0x72, 0x50, 0xc5, 0x5e, 0x53, 0x91, 0x09);
+        public static readonly Guid CM_GridView_ChildViews = new Guid(0x13fe1f54, 0xb110, 0x4959, 0x8d, 0x7c, 0xae, 0x5b, 0xfe, 0xce, 0x19, 0xdd);
+        public static readonly Guid CM_Bar_ItemName = new Guid(0x93d5b211, 0xc32e, 0x4450, 0x99, 0xb9, 0x1a, 0xb3, 0x19, 0x71, 0x40, 0xe9);
+        public static readonly Guid CM_Bar_ItemX = new Guid(0x17e207d3, 0x0730, 0x429d, 0xbe, 0xb5, 0x38, 0xc3, 0xf7, 0xac, 0x42, 0xef);
+        public static readonly Guid CM_Bar_ItemY = new Guid(0x5fd649af, 0x2565, 0x4064, 0x85, 0x42, 0xdb, 0x27, 0x7f, 0x23, 0xd6, 0x43);
+        public static readonly Guid CM_Bar_ItemChecked = new Guid(0x87cfc066, 0xf68b, 0x4ca7, 0xaf, 0x4f, 0x27, 0x46, 0x8c, 0x9c, 0x37, 0xbd);
+        public static readonly Guid CM_ExplorerBar_ItemName = new Guid(0x3218fa03, 0xe470, 0x4a33, 0x9c, 0xb2, 0x10, 0xe1, 0xff, 0x9d, 0xb8, 0x55);
+        public static readonly Guid CM_ExplorerBar_GroupName = new Guid(0xee02e3e7, 0x09cf, 0x4582, 0xba, 0xa3, 0x28, 0xab, 0xcd, 0x85, 0x43, 0xc4);
+        public static readonly Guid CM_ExplorerBar_GroupExpanded = new Guid(0xdac6b8e7, 0xe6f8, 0x4df9, 0xb8, 0xcb, 0x50, 0x90, 0x25, 0x57, 0xb8, 0x1c);
+        public static readonly Guid CM_StatusBar_ItemName = new Guid(0xa8f82254, 0xfc3d, 0x4133, 0xaf, 0x9c, 0x55, 0x90, 0x3b, 0xba, 0x4a, 0xd8);
+        public static readonly Guid CM_StatusBar_ItemX = new Guid(0x059c06a9, 0x8089, 0x4a59, 0xa7, 0x7d, 0xce, 0x35, 0x66, 0xe8, 0x08, 0x91);
+        public static readonly Guid CM_StatusBar_ItemY = new Guid(0x05e82f71, 0x07eb, 0x4ec9, 0x9f, 0x22, 0x95, 0xc7, 0x34, 0x21, 0xf7, 0x94);
+        public static readonly Guid CM_PropertyGridView_Entries = new Guid(0xdbd76220, 0xbd77, 0x46ff, 0x83, 0xf1, 0x54, 0x4f, 0x7d, 0x10, 0x24, 0x39);
+        public static readonly Guid CM_PropertyGridView_ItemX = new Guid(0x345997ee, 0x9da2, 0x4616, 0xa4, 0xab, 0x8d, 0xc9, 0xdd, 0x3d, 0x18, 0xa3);
+        public static readonly Guid CM_PropertyGridView_ItemY = new Guid(0x7c83a3d4, 0xa1a9, 0x447e, 0xa5, 0xf4, 0x4a, 0x50, 0x87, 0xd8, 0x0a, 0x75);
+        public static readonly Guid CM_PropertyGridView_EntryExpanded = new Guid(0xaf146a18, 0x249a, 0x412a, 0xac, 0x6c, 0xb5, 0xc3, 0x9c, 0x27, 0x30, 0x7a);
+        public static readonly Guid CM_TextEdit_Text = new Guid(0x2460b861, 0x15da, 0x48fd, 0x9c, 0x13, 0x6f, 0x49, 0x7e, 0x96, 0x0b, 0x96);
     }
 }

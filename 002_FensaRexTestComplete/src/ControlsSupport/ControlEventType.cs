@@ -2,53 +2,51 @@ using System;
 
 namespace FensaRex.TestComplete.ControlsSupport {
     /// <summary>
-    /// Event type identifiers for generic control steps. No initializer is shown here, so each
-    /// field holds whatever a static constructor elsewhere assigns. Without one, every field equals
-    /// Guid.Empty and the event types cannot be told apart.
+    /// Event type identifiers for generic control steps.
     /// </summary>
     internal sealed class ControlEventType {
-        public static readonly Guid CM_Button_ClickButton_Event;
-        public static readonly Guid CM_RadioButton_ClickButton_Event;
-        public static readonly Guid CM_CheckBox_ClickButton_Event;
-        public static readonly Guid CM_ToggleButton_ClickButton_Event;
-        public static readonly Guid CM_DropDownButton_ClickButton_Event;
-        public static readonly Guid CM_DropDownButton_DropDown_Event;
-        public static readonly Guid CM_SimpleHyperLink_ClickLink_Event;
-        public static readonly Guid CM_ScrollBar_wPosition_Event;
-        public static readonly Guid CM_TrackBar_wPosition_Event;
-        public static readonly Guid CM_DropDown_DropDown_Event;
-        public static readonly Guid CM_ComboBox_ClickItem_Event;
-        public static readonly Guid CM_RadioGroup_ClickItem_Event;
-        public static readonly Guid CM_CheckedListBox_CheckItem_Event;
-        public static readonly Guid CM_ListBox_ClickItem_Event;
-        public static readonly Guid CM_ListBox_DblClickItem_Event;
-        public static readonly Guid CM_TabControl_ClickTab_Event;
-        public static readonly Guid CM_ClosableTabControl_CloseTab_Event;
-        public static readonly Guid CM_TreeView_ClickItem_Event;
-        public static readonly Guid CM_TreeView_DblClickItem_Event;
-        public static readonly Guid CM_TreeView_ExpandItem_Event;
-        public static readonly Guid CM_GridView_ClickCell_Event;
-        public static readonly Guid CM_GridView_DblClickCell_Event;
-        public static readonly Guid CM_GridView_ClickRowIndicator_Event;
-        public static readonly Guid CM_GridView_DblClickRowIndicator_Event;
-        public static readonly Guid CM_GridView_ClickColumnHeader_Event;
-        public static readonly Guid CM_GridView_DblClickColumnHeader_Event;
-        public static readonly Guid CM_GridView_ClickNewRowCell_Event;
-        public static readonly Guid CM_GridView_DblClickNewRowCell_Event;
-        public static readonly Guid CM_GridView_ClickNewRowIndicator_Event;
-        public static readonly Guid CM_GridView_DblClickNewRowIndicator_Event;
-        public static readonly Guid CM_Bar_ClickItem_Event;
-        public static readonly Guid CM_Bar_DblClickItem_Event;
-        public static readonly Guid CM_Bar_CheckItem_Event;
-        public static readonly Guid CM_ExplorerBar_ClickItem_Event;
-        public static readonly Guid CM_ExplorerBar_ExpandGroup_Event;
-        public static readonly Guid CM_StatusBar_ClickItem_Event;
-        public static readonly Guid CM_StatusBar_DblClickItem_Event;
-        public static readonly Guid CM_PropertyGridView_ClickLabel_Event;
-        public static readonly Guid CM_PropertyGridView_DblClickLabel_Event;
-        public static readonly Guid CM_PropertyGridView_ClickValue_Event;
-        public static readonly Guid CM_PropertyGridView_DblClickValue_Event;
-        public static readonly Guid CM_PropertyGridView_Expand_Event;
-        public static readonly Guid CM_TextEdit_SetText_Event;
+        public static readonly Guid CM_Button_ClickButton_Event = new Guid(0xc6c849a1, 0xf938, 0x4ac0, 0x9b, 0x24, 0x2b, 0x64, 0x4b, 0xe5, 0x0d, 0x60);
+        public static readonly Guid CM_RadioButton_ClickButton_Event = new Guid(0x452c1705, 0xf846, 0x4e91, 0xa6, 0xc0, 0xfd, 0x8a, 0x53, 0x93, 0xa5, 0x67);
+        public static readonly Guid CM_CheckBox_ClickButton_Event = new Guid(0x5d69e7e5, 0x62fe, 0x49fb, 0x88, 0xd2, 0xe5, 0x0c, 0xbf, 0xe1, 0x0e, 0xab);
+        public static readonly Guid CM_ToggleButton_ClickButton_Event = new Guid(0x5ace7caa, 0x049c, 0x4f82, 0x9b, 0x4d, 0xd9, 0xd2, 0x0e, 0x8d, 0x1f, 0x10);
+        public static readonly Guid CM_DropDownButton_ClickButton_Event = new Guid(0x569bde81, 0x3ad9, 0x4009, 0x8f, 0xe9, 0x01, 0x84, 0x6c, 0xab, 0x1c, 0x79);
+        public static readonly Guid CM_DropDownButton_DropDown_Event = new Guid(0x9d77f132, 0x9624, 0x4e86, 0xaf, 0x5c, 0x34, 0xe7, 0x0c, 0x2e, 0xc9, 0x1a);
+        public static readonly Guid CM_SimpleHyperLink_ClickLink_Event = new Guid(0x3048e53b, 0xc184, 0x4bd0, 0xad, 0x0b, 0x67, 0x61, 0x0a, 0x44, 0xda, 0x4c);
+        public static readonly Guid CM_ScrollBar_wPosition_Event = new Guid(0x98df760c, 0x20d1, 0x47ac, 0x80, 0x58, 0xa7, 0x7c, 0x0c, 0xef, 0x97, 0x97);
+        public static readonly Guid CM_TrackBar_wPosition_Event = new Guid(0x222edd8a, 0x546c, 0x4def, 0xbf, 0x93, 0x8b, 0x8d, 0xea, 0x6e, 0xfa, 0xcf);
+        public static readonly Guid CM_DropDown_DropDown_Event = new Guid(0x3f11c2cb, 0x3d3a, 0x41fd, 0x97, 0x44, 0x01, 0xa9, 0x09, 0x62, 0xfa, 0x98);
+        public static readonly Guid CM_ComboBox_ClickItem_Event = new Guid(0xfc60baa3, 0x3e03, 0x47aa, 0x9f, 0x79, 0xe8, 0xb5, 0xa6, 0x17, 0xd0, 0x7e);
+        public static readonly Guid CM_RadioGroup_ClickItem_Event = new Guid(0xe9b14f58, 0x8ac3, 0x47fd, 0x95, 0x6f, 0x3f, 0xb0, 0x32, 0x7e, 0x5a, 0xae);
+        public static readonly Guid CM_CheckedListBox_CheckItem_Event = new Guid(0x60cdc882, 0x9200, 0x4e6f, 0x81, 0xa1, 0x7f, 0x21, 0x00, 0xd8, 0x16, 0x56);
+        public static readonly Guid CM_ListBox_ClickItem_Event = new Guid(0xb3cdac4e, 0x5ea1, 0x4518, 0x83, 0x74, 0x60, 0xd1, 0x45, 0x95, 0xc0, 0x27);
+        public static readonly Guid CM_ListBox_DblClickItem_Event = new Guid(0x9d32af47, 0x8cfd, 0x4515, 0xb9, 0xc7, 0xa7, 0x13, 0x92, 0xdd, 0xee, 0xef);
+        public static readonly Guid CM_TabControl_ClickTab_Event = new Guid(0xab84c650, 0x268f, 0x4b81, 0x94, 0xf1, 0xbb, 0xc8, 0xb6, 0x5f, 0x8e, 0xd5);
+        public static readonly Guid CM_ClosableTabControl_CloseTab_Event = new Guid(0x0d6c9df8, 0x9b47, 0x4db9, 0x96, 0xf2, 0x47, 0x95, 0x17, 0x69, 0x9c, 0xc6);
+        public static readonly Guid CM_TreeView_ClickItem_Event = new Guid(0x3c17f34d, 0xaa92, 0x4e15, 0xa3, 0xef, 0x9c, 0xf0, 0xf5, 0xf1, 0x5a, 0x92);
+        public static readonly Guid CM_TreeView_DblClickItem_Event = new Guid(0xd9e9c0b2, 0x2370, 0x4a63, 0xaf, 0x51, 0x97, 0x00, 0xf1, 0xa5, 0x70, 0xac);
+        public static readonly Guid CM_TreeView_ExpandItem_Event = new Guid(0x8b1b62dc, 0xf225, 0x4c26, 0x9d, 0x4a, 0x09, 0x3b, 0xaf, 0xd9, 0xa7, 0xa7);
+        public static readonly Guid CM_GridView_ClickCell_Event = new Guid(0xb353a5c5, 0x234f, 0x4919, 0x94, 0xb5, 0x36, 0x5d, 0xc9, 0x5c, 0x23, 0xe3);
+        public static readonly Guid CM_GridView_DblClickCell_Event = new Guid(0xd1012fcb, 0x2e14, 0x4044, 0x9d, 0x81, 0x67, 0x9e, 0x1c, 0xa3, 0x0b, 0x11);
+        public static readonly Guid CM_GridView_ClickRowIndicator_Event = new Guid(0xe8329c47, 0x10c4, 0x4944, 0x8c, 0x5d, 0xac, 0xca, 0xd0, 0xcd, 0x5d, 0x96);
+        public static readonly Guid CM_GridView_DblClickRowIndicator_Event = new Guid(0xe1d2f08b, 0x6edb, 0x499f, 0x8d, 0x38, 0x92, 0x0b, 0x9a, 0x53, 0x64, 0x87);
+        public static readonly Guid CM_GridView_ClickColumnHeader_Event = new Guid(0x06eb64ab, 0x714e, 0x4fad, 0xa3, 0x77, 0x4e, 0xdf, 0x71, 0xb9, 0xeb, 0x24);
+        public static readonly Guid CM_GridView_DblClickColumnHeader_Event = new Guid(0x23555f02, 0x6932, 0x450d, 0x99, 0x5b, 0xba, 0x08, 0xfd, 0x28, 0xa9, 0x26);
+        public static readonly Guid CM_GridView_ClickNewRowCell_Event = new Guid(0xfb732499, 0xe759, 0x4e25, 0xb6, 0xb1, 0xe9, 0x18, 0x22, 0x82, 0x78, 0xd3);
+        public static readonly Guid CM_GridView_DblClickNewRowCell_Event = new Guid(0x3c117b07, 0x335d, 0x4a07, 0xb4, 0x4c, 0x03, 0x4e, 0x3f, 0x73, 0x00, 0x5d);
+        public static readonly Guid CM_GridView_ClickNewRowIndicator_Event = new Guid(0xc3b359de, 0x93ad, 0x4dac, 0xb7, 0x6b, 0x31, 0x16, 0x07, 0xf7, 0x29, 0x18);
+        public static readonly Guid CM_GridView_DblClickNewRowIndicator_Event = new Guid(0xac81bb91, 0xac68, 0x412f, 0xa6, 0x18, 0xce, 0x0b, 0x45, 0x36, 0xa7, 0xfd);
+        public static readonly Guid CM_Bar_ClickItem_Event = new Guid(0x1cd43157, 0x9a3e, 0x42cc, 0x94, 0xfd, 0xd1, 0x31, 0x02, 0xf9, 0x65, 0x68);
+        public static readonly Guid CM_Bar_DblClickItem_Event = new Guid(0x706e5342, 0x590b, 0x4ad9, 0x91, 0xa1, 0x6f, 0xbf, 0x72, 0x02, 0x1c, 0x49);
+        public static readonly Guid CM_Bar_CheckItem_Event = new Guid(0xb2e674d6, 0xbf75, 0x4494, 0xbc, 0x96, 0xe7, 0x6d, 0x25, 0xb5, 0x9f, 0x01);
+        public static readonly Guid CM_ExplorerBar_ClickItem_Event = new Guid(0x720c4793, 0x3c81, 0x4aa9, 0x93, 0x60, 0x61, 0x82, 0x85, 0xe9, 0xf8, 0x74);
+        public static readonly Guid CM_ExplorerBar_ExpandGroup_Event = new Guid(0x220321de, 0x6b75, 0x4f52, 0x82, 0x2c, 0x56, 0x52, 0x66, 0x0c, 0x17, 0x50);
+        public static readonly Guid CM_StatusBar_ClickItem_Event = new Guid(0x051acd2c, 0x9686, 0x42a3, 0x87, 0xfd, 0xf7, 0x5f, 0x62, 0x92, 0x09, 0xec);
+        public static readonly Guid CM_StatusBar_DblClickItem_Event = new Guid(0x21ca974f, 0xba94, 0x40c3, 0x83, 0xd0, 0xb7, 0xdc, 0x17, 0xc8, 0xd6, 0x17);
+        public static readonly Guid CM_PropertyGridView_ClickLabel_Event = new Guid(0xabae1e4a, 0x778f, 0x4975, 0x98, 0xf8, 0x6a, 0xe1, 0x53, 0x00, 0x23, 0xc1);
+        public static readonly Guid CM_PropertyGridView_DblClickLabel_Event = new Guid(0xc9a77ccd, 0xbdcd, 0x4ed5, 0x98, 0xa9, 0x21, 0xc8, 0xe0, 0x5e, 0x04, 0x07);
+        public static readonly Guid CM_PropertyGridView_ClickValue_Event = new Guid(0x726ca14b, 0xc692, 0x470b, 0x82, 0xf7, 0xf7, 0x89, 0x08, 0x8e, 0x3f, 0xb3);
+        public static readonly Guid CM_PropertyGridView_DblClickValue_Event = new Guid(0xc5c12231, 0xf983, 0x4e2b, 0x8d, 0x85, 0xc2, 0xf2, 0xf0, 0x4d, 0x3f, 0xd6);
+        public static readonly Guid CM_PropertyGridView_Expand_Event = new Guid(0x2831349d, 0x4787, 0x4f78, 0x85, 0x0f, 0x88, 0x70, 0x2f, 0x16, 0x13, 0xdd);
+        public static readonly Guid CM_TextEdit_SetText_Event = new Guid(0xcaa58784, 0x343c, 0x4538, 0x86, 0xb5, 0x45, 0xc1, 0xba, 0x86, 0xfb, 0x56);
     }
 }
