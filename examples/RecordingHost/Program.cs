@@ -13,6 +13,8 @@ using DevExpress.XtraEditors.Controls;
 using DevExpressSupport = FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport;
 using Syncfusion.Windows.Forms.Tools;
 using SyncfusionSupport = FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport;
+using Telerik.WinControls.UI;
+using TelerikSupport = FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport;
 using MicrosoftSupport = FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport;
 
 public static class Scenarios
@@ -123,6 +125,19 @@ public static class Scenarios
             toolBar.Bar.Items.AddRange(new object[] { bold, more });
             Record(host, new SyncfusionSupport.XPToolBarBarItemRecordingProvider(), toolBar, c => bold.Checked = true, c => more.Checked = true, c => bold.Checked = false);
         },
+        ["Telerik.RadCalendar"] = host => Record(host, new TelerikSupport.RadCalendarRecordingProvider(), new RadCalendar(), c => c.FocusedDate = new DateTime(2026, 7, 4)),
+        ["Telerik.RadCheckBox"] = host => Record(host, new TelerikSupport.RadCheckBoxRecordingProvider(), new RadCheckBox(),
+            c => c.ToggleState = Telerik.WinControls.Enumerations.ToggleState.On, c => c.ToggleState = Telerik.WinControls.Enumerations.ToggleState.Indeterminate),
+        ["Telerik.RadComboBox"] = host => Record(host, new TelerikSupport.RadComboBoxRecordingProvider(), new RadComboBox(), c => c.ShowDropDown(), c => c.CloseDropDown()),
+        ["Telerik.RadDateTimePicker"] = host => Record(host, new TelerikSupport.RadDateTimePickerRecordingProvider(), new RadDateTimePicker(), c => c.Value = new DateTime(2027, 2, 1)),
+        ["Telerik.RadMaskedEditBox"] = host => Record(host, new TelerikSupport.RadMaskedEditBoxRecordingProvider(), new RadMaskedEditBox(), c => c.Text = "555-0100"),
+        ["Telerik.RadMultiColumnComboBox"] = host => Record(host, new TelerikSupport.RadMultiColumnComboBoxRecordingProvider(), new RadMultiColumnComboBox(), c => c.ShowDropDown(), c => c.CloseDropDown()),
+        ["Telerik.RadScrollBar"] = host => Record(host, new TelerikSupport.RadScrollBarRecordingProvider(), new RadScrollBar(), c => c.Value = 64),
+        ["Telerik.RadSpinEditor"] = host => Record(host, new TelerikSupport.RadSpinEditorRecordingProvider(), new RadSpinEditor(), c => c.Value = 3.25m),
+        ["Telerik.RadTextBox"] = host => Record(host, new TelerikSupport.RadTextBoxRecordingProvider(), new RadTextBox(), c => c.Text = "hello"),
+        ["Telerik.RadToggleButton"] = host => Record(host, new TelerikSupport.RadToggleButtonRecordingProvider(), new RadToggleButton(),
+            c => c.ToggleState = Telerik.WinControls.Enumerations.ToggleState.On, c => c.ToggleState = Telerik.WinControls.Enumerations.ToggleState.Off),
+        ["Telerik.RadTrackBar"] = host => Record(host, new TelerikSupport.RadTrackBarRecordingProvider(), new RadTrackBar(), c => c.Value = 9),
     };
 
     public static void Main(string[] args)

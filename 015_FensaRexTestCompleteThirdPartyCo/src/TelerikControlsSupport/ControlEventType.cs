@@ -41,6 +41,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport
         // (c577ff04-0ca0-4b79-8786-a047a1dfbc53): Change date by the user in RadTimePicker
         static public readonly Guid TP_TelerikRadDateTimePickerValueChangedEvent = new Guid(0xc577ff04, 0x0ca0, 0x4b79, 0x87, 0x86, 0xa0, 0x47, 0xa1, 0xdf, 0xbc, 0x53);
         // Selected date of a calendar or date picker
-        static public readonly Guid TP_CalendarSelectedDate;
+        static public readonly Guid TP_CalendarSelectedDate = new Guid(0x6c1e0d52, 0x9b3a, 0x4f17, 0x8d, 0x2e, 0x5a, 0x41, 0xc7, 0x93, 0x0b, 0x6e);
     }
 }
