@@ -15,6 +15,8 @@ using Syncfusion.Windows.Forms.Tools;
 using SyncfusionSupport = FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport;
 using Telerik.WinControls.UI;
 using TelerikSupport = FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport;
+using Infragistics.Win.UltraWinEditors;
+using InfragisticsSupport = FensaRex.TestComplete.ThirdPartyControls.InfragisticsControlsSupport;
 using MicrosoftSupport = FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport;
 
 public static class Scenarios
@@ -138,6 +140,47 @@ public static class Scenarios
         ["Telerik.RadToggleButton"] = host => Record(host, new TelerikSupport.RadToggleButtonRecordingProvider(), new RadToggleButton(),
             c => c.ToggleState = Telerik.WinControls.Enumerations.ToggleState.On, c => c.ToggleState = Telerik.WinControls.Enumerations.ToggleState.Off),
         ["Telerik.RadTrackBar"] = host => Record(host, new TelerikSupport.RadTrackBarRecordingProvider(), new RadTrackBar(), c => c.Value = 9),
+        ["Infragistics.UltraButton"] = host => Record(host, new InfragisticsSupport.UltraButtonRecordingProvider(), new Infragistics.Win.Misc.UltraButton(), c => c.PerformClick()),
+        ["Infragistics.UltraDropDownButton"] = host => Record(host, new InfragisticsSupport.UltraDropDownButtonRecordingProvider(), new Infragistics.Win.Misc.UltraDropDownButton(),
+            c => c.PerformClick(), c => c.DropDown(), c => c.CloseUp()),
+        ["Infragistics.EditorButtons"] = host =>
+        {
+            var editor = new UltraTextEditor();
+            var state = editor.AddButton(new StateEditorButton());
+            var list = editor.AddButton(new DropDownEditorButton());
+            var button = editor.AddButton(new EditorButton());
+            var spin = editor.AddButton(new SpinEditorButton());
+            Record(host, new InfragisticsSupport.UltraEditorButtonsRecordingProvider(), editor, c => state.CheckState = CheckState.Checked,
+                c => list.DropDown(), c => list.CloseUp(), c => button.PerformClick(), c => spin.Spin(Infragistics.Win.SpinButtonItem.NextItem), c => spin.Spin(Infragistics.Win.SpinButtonItem.First));
+        },
+        ["Infragistics.UltraExplorerBar"] = host =>
+        {
+            var bar = new Infragistics.Win.UltraWinExplorerBar.UltraExplorerBar();
+            var tasks = bar.Add("Tasks");
+            Record(host, new InfragisticsSupport.UltraExplorerBarRecordingProvider(), bar, c => tasks.Expanded = true, c => tasks.Expanded = false, c => c.SelectedGroup = tasks);
+        },
+        ["Infragistics.UltraGrid"] = host =>
+        {
+            var grid = new Infragistics.Win.UltraWinGrid.UltraGrid();
+            grid.AddRow();
+            var row = grid.AddRow();
+            Record(host, new InfragisticsSupport.UltraGridRecordingProvider(), grid, c => row.Expanded = true, c => row.Expanded = false);
+        },
+        ["Infragistics.UltraTabControl"] = host =>
+        {
+            var tabs = new Infragistics.Win.UltraWinTabControl.UltraTabControl();
+            var general = tabs.Add("General");
+            var second = tabs.Add("Extra");
+            var third = tabs.Add("Extra");
+            Record(host, new InfragisticsSupport.UltraTabControlRecordingProvider(), tabs, c => c.ActiveTab = general, c => c.ActiveTab = third, c => second.Close());
+        },
+        ["Infragistics.UltraTree"] = host =>
+        {
+            var tree = new Infragistics.Win.UltraWinTree.UltraTree();
+            var folder = tree.Add("Root").Add("Folder");
+            folder.Add("File");
+            Record(host, new InfragisticsSupport.UltraTreeRecordingProvider(), tree, c => folder.Expanded = true, c => folder.Expanded = false);
+        },
     };
 
     public static void Main(string[] args)

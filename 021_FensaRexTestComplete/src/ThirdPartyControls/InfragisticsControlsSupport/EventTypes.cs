@@ -54,7 +54,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls.InfragisticsControlsSupport
       public static readonly Guid TP_InfragisticsUltraEditorButtons_SpinDirection =
           new Guid("55093D73-E820-42b2-A0C1-CBD0B1116F4C");
       public static readonly Guid TP_InfragisticsUltraEditorButtons_CheckState =
-          new Guid("CABED1FF-F7E5-4390-9DTP-F3DB52202945");
+          new Guid("CABED1FF-F7E5-4390-9D7F-F3DB52202945");
       public static readonly Guid TP_InfragisticsUltraEditorButtons_ClickCount =
           new Guid("8D5A3F5B-6DEA-48cd-AF48-E044EE43B7D6");
       public static readonly Guid TP_GridExpandState =
