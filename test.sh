@@ -6,11 +6,16 @@ export MONO_IOMAP=all
 dotnet build FensaRex.slnx -nologo -v q -clp:ErrorsOnly
 RUNNER=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe)
 mkdir -p out
+rm -f out/*.xml
 status=0
-xvfb-run -a mono "$RUNNER" $(ls tests/*/bin/Debug/*.Tests.dll tests/*/bin/Debug/*.Tests.exe 2>/dev/null) -noappdomain -parallel none -xml out/tests.xml || status=$?
+# One process a test assembly: the programs under test keep process-wide state (WinForms, the stand-ins).
+for tests in tests/*/bin/Debug/*.Tests.dll tests/*/bin/Debug/*.Tests.exe; do
+  [ -f "$tests" ] || continue
+  xvfb-run -a mono "$RUNNER" "$tests" -noappdomain -parallel none -nologo -xml "out/$(basename "$tests").xml" || status=$?
+done
 python3 - <<'PY'
-import xml.etree.ElementTree as ET
-r = ET.parse("out/tests.xml").getroot().findall("assembly")
+import glob, xml.etree.ElementTree as ET
+r = [a for f in glob.glob("out/*.xml") for a in ET.parse(f).getroot().findall("assembly")]
 passed = sum(int(a.get("passed")) for a in r); failed = sum(int(a.get("failed")) + int(a.get("errors", 0)) for a in r)
 print(f"{passed} passed, {failed} failed, {sum(int(a.get('skipped')) for a in r)} skipped")
 PY
