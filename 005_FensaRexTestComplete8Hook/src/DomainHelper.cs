@@ -78,7 +78,8 @@ namespace FensaRex.TestComplete8.Hook
 
             // After this release the callback must not be called again. That is why every path
             // reaches DoDispose only once.
-            Marshal.ReleaseComObject(callback);
+            if (Marshal.IsComObject(callback))
+                Marshal.ReleaseComObject(callback);
             callback = null;
             domain = null;
             
@@ -615,7 +616,10 @@ namespace FensaRex.TestComplete8.Hook
 			// managed object is restored before any conversion.
 			if (arg is ObjectWrapper3)
 				arg = (arg as ObjectWrapper3).GetSource();
-			if (toType.IsArray)
+			// A ref or out parameter takes a value of the type it refers to.
+			if (toType.IsByRef)
+				toType = toType.GetElementType();
+			if (toType.IsArray && arg != null)
 			{
 				// Handle multi-dimensional arrays
 				Array sourceArray = (Array)arg;
@@ -633,13 +637,14 @@ namespace FensaRex.TestComplete8.Hook
 				for (int i = 0; i < sourceArray.Length; i++)
 				{
 					// Splits the flat counter into one index per dimension, first dimension
-					// fastest. With lengths {2,3}, i=4 gives index {0,2}, and i from 0 to 5 visits
-					// each of the six cells once. An empty array never enters this loop, so a zero
-					// length is never divided by.
+					// fastest, each counted from its lower bound. With lengths {2,3} and lower
+					// bounds 0, i=4 gives index {0,2}, and i from 0 to 5 visits each of the six
+					// cells once. An empty array never enters this loop, so a zero length is never
+					// divided by.
 					int k = i;
 					for (int r = 0; r < rank; r++)
 					{
-						index[r] = k % lengths[r];
+						index[r] = lowerBounds[r] + k % lengths[r];
 						k = k / lengths[r];
 					}
 					object srcValue = sourceArray.GetValue(index);
@@ -787,8 +792,14 @@ namespace FensaRex.TestComplete8.Hook
 
 			if (canRead)
 				firstMethod = getMethod = property.GetGetMethod(true);
+			// The getter decides whether the property is public; the setter only when there is
+			// no getter.
 			if (canWrite)
-				firstMethod = setMethod = property.GetSetMethod(true);
+			{
+				setMethod = property.GetSetMethod(true);
+				if (firstMethod == null)
+					firstMethod = setMethod;
+			}
 			if (firstMethod == null) 
 				return false;
 			isPublic = firstMethod.IsPublic;

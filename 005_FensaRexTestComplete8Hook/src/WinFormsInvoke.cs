@@ -180,7 +180,8 @@ namespace FensaRex.TestComplete8.Hook
 			{
 				// Releases the caller's COM reference on every path, including the direct
 				// same-thread call.
-				Marshal.ReleaseComObject(events);
+				if (Marshal.IsComObject(events))
+					Marshal.ReleaseComObject(events);
 			}
 		}
 
@@ -202,7 +203,8 @@ namespace FensaRex.TestComplete8.Hook
 		private void SimpleInvokeAsync(object events, Int64 func, Int64 data)
 		{
 			SimpleInvoke(events, func, data);
-			Marshal.ReleaseComObject(events);
+			if (Marshal.IsComObject(events))
+				Marshal.ReleaseComObject(events);
 		}
 
 		private void SimpleInvoke(object events, Int64 func, Int64 data)
