@@ -259,21 +259,45 @@ namespace DevExpress.XtraTreeList.Nodes
     {
         internal TreeList Owner;
         bool expanded;
+        readonly Dictionary<int, object> values = new Dictionary<int, object>();
         public List<TreeListNode> Nodes { get; } = new List<TreeListNode>();
         public TreeListNode ParentNode { get; internal set; }
         public int Id { get; internal set; }
+        public object Tag { get; set; }
+        public int Level => ParentNode == null ? 0 : ParentNode.Level + 1;
+
+        public void SetValue(int columnIndex, object value) => values[columnIndex] = value;
+        public object GetValue(int columnIndex) => values.TryGetValue(columnIndex, out object value) ? value : null;
 
         /// <summary>Expanding or collapsing asks the tree list first; a handler may refuse.</summary>
         public bool Expanded
         {
             get => expanded;
-            set { if (expanded != value && Owner.Allow(this, value)) expanded = value; }
+            set { if (expanded != value && Owner.Allow(this, value)) { expanded = value; Owner.Invalidate(); } }
         }
+    }
+}
+
+namespace DevExpress.XtraTreeList.Columns
+{
+    [Flags]
+    public enum ColumnOptions { CanMoved = 1, CanResized = 2, CanSorted = 4, CanFiltered = 8, ShowInCustomizationForm = 16 }
+
+    public class TreeListColumn
+    {
+        public string Caption { get; set; }
+        public string FieldName { get; set; }
+        public string Name { get; set; }
+        public ColumnOptions Options { get; set; }
+        public int VisibleIndex { get; set; }
     }
 }
 
 namespace DevExpress.XtraTreeList
 {
+    using System.Drawing;
+    using System.Linq;
+    using DevExpress.XtraTreeList.Columns;
     using DevExpress.XtraTreeList.Nodes;
 
     public class BeforeExpandEventArgs : EventArgs
@@ -294,12 +318,49 @@ namespace DevExpress.XtraTreeList
 
     public delegate void BeforeCollapseEventHandler(object sender, BeforeCollapseEventArgs e);
 
-    public class TreeList : Control
+    public class GetStateImageEventArgs : EventArgs
     {
+        public GetStateImageEventArgs(TreeListNode node) { Node = node; }
+        public TreeListNode Node { get; }
+        public int NodeImageIndex { get; set; } = -1;
+    }
+
+    public delegate void GetStateImageEventHandler(object sender, GetStateImageEventArgs e);
+
+    public enum HitInfoType { None, Cell, StateImage, Button }
+
+    public class TreeListHitInfo
+    {
+        internal TreeListHitInfo(HitInfoType type, TreeListNode node) { HitInfoType = type; Node = node; }
+        public HitInfoType HitInfoType { get; }
+        public TreeListNode Node { get; }
+    }
+
+    /// <summary>
+    /// A tree of rows: a row a visible node, its level indented, then its state image and the
+    /// values of its columns.
+    /// </summary>
+    public class TreeList : Control, System.ComponentModel.ISupportInitialize
+    {
+        public const int RowHeight = 18, Indent = 18, StateImageWidth = 16;
         readonly List<TreeListNode> all = new List<TreeListNode>();
+        int updates;
         public List<TreeListNode> Nodes { get; } = new List<TreeListNode>();
+        public List<TreeListColumn> Columns { get; } = new List<TreeListColumn>();
+        public ImageList StateImageList { get; set; }
+        public TreeListNode FocusedNode { get; set; }
         public event BeforeExpandEventHandler BeforeExpand;
         public event BeforeCollapseEventHandler BeforeCollapse;
+        public event GetStateImageEventHandler GetStateImage;
+
+        public TreeList() { DoubleBuffered = true; }
+
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
+        public void BeginUpdate() => updates++;
+        public void EndUpdate() { if (--updates == 0) Invalidate(); }
+        public void BeginUnboundLoad() => BeginUpdate();
+        public void EndUnboundLoad() => EndUpdate();
 
         /// <summary>Adds a node under the node with the parent's id (-1: at the top).</summary>
         public TreeListNode AppendNode(object nodeData, int parentNodeId)
@@ -307,6 +368,7 @@ namespace DevExpress.XtraTreeList
             var node = new TreeListNode { Owner = this, Id = all.Count, ParentNode = parentNodeId >= 0 ? all[parentNodeId] : null };
             all.Add(node);
             (node.ParentNode != null ? node.ParentNode.Nodes : Nodes).Add(node);
+            if (FocusedNode == null) FocusedNode = node;
             return node;
         }
 
@@ -321,6 +383,77 @@ namespace DevExpress.XtraTreeList
             var c = new BeforeCollapseEventArgs(node);
             BeforeCollapse?.Invoke(this, c);
             return c.CanCollapse;
+        }
+
+        /// <summary>The rows shown: the top nodes and the children of expanded nodes.</summary>
+        public List<TreeListNode> VisibleNodes()
+        {
+            var rows = new List<TreeListNode>();
+            void Add(IEnumerable<TreeListNode> nodes)
+            {
+                foreach (TreeListNode n in nodes)
+                {
+                    rows.Add(n);
+                    if (n.Expanded) Add(n.Nodes);
+                }
+            }
+            Add(Nodes);
+            return rows;
+        }
+
+        /// <summary>Asks the GetStateImage handlers for the node's state image.</summary>
+        public int GetStateImageIndex(TreeListNode node)
+        {
+            var e = new GetStateImageEventArgs(node);
+            GetStateImage?.Invoke(this, e);
+            return e.NodeImageIndex;
+        }
+
+        public TreeListHitInfo GetHitInfo(Point point)
+        {
+            List<TreeListNode> rows = VisibleNodes();
+            int row = point.Y / RowHeight;
+            if (point.Y < 0 || row >= rows.Count) return new TreeListHitInfo(HitInfoType.None, null);
+            TreeListNode node = rows[row];
+            int imageLeft = node.Level * Indent + Indent;
+            if (point.X >= imageLeft && point.X < imageLeft + StateImageWidth) return new TreeListHitInfo(HitInfoType.StateImage, node);
+            return new TreeListHitInfo(point.X < imageLeft ? HitInfoType.Button : HitInfoType.Cell, node);
+        }
+
+        protected override void OnMouseDown(MouseEventArgs e)
+        {
+            TreeListHitInfo hit = GetHitInfo(e.Location);
+            if (hit.Node != null)
+            {
+                FocusedNode = hit.Node;
+                if (hit.HitInfoType == HitInfoType.Button) hit.Node.Expanded = !hit.Node.Expanded;
+            }
+            base.OnMouseDown(e);
+            Invalidate();
+        }
+
+        protected override void OnKeyUp(KeyEventArgs e)
+        {
+            base.OnKeyUp(e);
+            Invalidate();
+        }
+
+        protected override void OnPaint(PaintEventArgs e)
+        {
+            base.OnPaint(e);
+            if (updates > 0) return;
+            List<TreeListNode> rows = VisibleNodes();
+            for (int i = 0; i < rows.Count; i++)
+            {
+                TreeListNode node = rows[i];
+                int y = i * RowHeight, x = node.Level * Indent;
+                if (node.Nodes.Count > 0) e.Graphics.DrawString(node.Expanded ? "-" : "+", Font, Brushes.Black, x + 4, y + 2);
+                int image = GetStateImageIndex(node);
+                if (StateImageList != null && image >= 0 && image < StateImageList.Images.Count)
+                    e.Graphics.DrawImage(StateImageList.Images[image], x + Indent, y + 1);
+                string text = string.Join("    ", Columns.OrderBy(c => c.VisibleIndex).Select((c, index) => Convert.ToString(node.GetValue(index))));
+                e.Graphics.DrawString(text, Font, node == FocusedNode ? Brushes.Blue : Brushes.Black, x + Indent + StateImageWidth + 4, y + 2);
+            }
         }
     }
 }

@@ -466,8 +466,8 @@ namespace TestComplete.VSI.Tests
         {
           XmlAttribute attrib = null;
 
-          // SerializeTestData writes no XML declaration, so the root element is the first node.
-          XmlNode rootNode = document.ChildNodes[0];
+          // The root element, also where a file starts with an XML declaration.
+          XmlNode rootNode = document.DocumentElement;
           if (rootNode.Name == rootTestElementName)
           {
 
