@@ -105,7 +105,7 @@ namespace FensaRex.TestComplete.AgAgent.Core {
             public bool SyncInvoke(ObjectWrapper syncObject,
                                           int funcLo, int funcHi, int dataLo, int dataHi,
                                           int timeout) {
-                return !SyncAgent.SyncInvoke(syncObject,
+                return !SyncAgent.SyncInvoke(ObjectWrapper.Unwrap(syncObject),
                                              new CallNativeFunctionDelegate(CallNativeFunction),
                                              new object[] { funcLo, funcHi, dataLo, dataHi },
                                              InteropAgent.GetUInt32FromInt32(timeout)).Timeouted;

@@ -91,7 +91,7 @@ namespace FensaRex.TestComplete.AgAgent.Core
 		/// <summary>
 		/// A timeout is reported as null, the same as a null result.
 		/// </summary>
-		internal static object SyncInvokeSmallTimeout( object syncObject, Delegate toCall, object[] args )
+		internal static object SyncInvokeSmallTimeout( object syncObject, Delegate toCall, params object[] args )
 		{
 			SyncInvokeResult retval = SyncInvoke( syncObject, toCall, args, defaultTimeout );
 			if( retval.Timeouted ) return null;

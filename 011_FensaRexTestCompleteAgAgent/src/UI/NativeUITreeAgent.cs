@@ -289,8 +289,10 @@ namespace FensaRex.TestComplete.AgAgent.UI
             // performance efficient termination check
             if (canUseName)
             {
+                // The pattern is settled only once both a second sibling of the same name and one
+                // of the same class and text are counted.
                 if (!(allowSiblingsWithSameName == true)) // allowSiblingsWithSameName == 0
-                    if (sameClassAndText > 1)
+                    if (sameName > 1 && sameClassAndText > 1)
                         return NativeUIAgent.VisualTreeVisitResult.Stop;
             }
             if (!canUseName)
@@ -440,7 +442,7 @@ namespace FensaRex.TestComplete.AgAgent.UI
         private static DependencyObject GetNUIObjectFromPointFromRoot(Point pointInApp, UIElement root)
         {
             // Let's see if the parent even contains the point.
-            Rect parentRect = UIElementAgent.UIElement_GetRectInApp(root, true);
+            Rect parentRect = UIElementAgent.UIElement_GetRectInApp(root, false);
             // Points outside the root rectangle return null without hit-testing.
             if (!parentRect.Contains(pointInApp))
                 return null;
@@ -457,7 +459,7 @@ namespace FensaRex.TestComplete.AgAgent.UI
                     {
                         // Elements are rechecked against their own rectangle, so only hits truly
                         // inside the bounds are kept.
-                        Rect childRect = UIElementAgent.UIElement_GetRectInApp(element, true);
+                        Rect childRect = UIElementAgent.UIElement_GetRectInApp(element, false);
                         if (childRect.Contains(pointInApp))
                             return element;
                     }

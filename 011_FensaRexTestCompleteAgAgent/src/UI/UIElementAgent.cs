@@ -7,7 +7,6 @@ using System.Windows;
 using System.Windows.Media;
 using System.Windows.Automation.Peers;
 using System.Windows.Browser;
-using FensaRex.TestComplete.AgAgent.UI.FindPlugins;
 using System.Windows.Documents;
 
 namespace FensaRex.TestComplete.AgAgent.UI
@@ -43,7 +42,7 @@ namespace FensaRex.TestComplete.AgAgent.UI
 
 			UIElement topRenderingComponent = null;
 			NativeUIAgent.FindTopRenderingComponentResult findRes = NativeUIAgent.FindTopRenderingComponent(self, out topRenderingComponent);
-			if (findRes == NativeUIAgent.FindTopRenderingComponentResult.Fail)
+			if (findRes == NativeUIAgent.FindTopRenderingComponentResult.NotFound)
 				return emptyRect;
 
             double dx = 0;

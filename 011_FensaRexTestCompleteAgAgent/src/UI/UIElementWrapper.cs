@@ -4,8 +4,6 @@ using System.Windows.Browser;
 using System.Windows.Controls;
 using System.Windows.Controls.Primitives;
 using FensaRex.TestComplete.AgAgent.Core;
-using FensaRex.TestComplete.AgAgent.AOP;
-using FensaRex.TestComplete.AgAgent.Utilities;
 using System.Windows.Automation.Peers;
 using System.Windows.Automation.Provider;
 using System.Security.Cryptography.X509Certificates;
