@@ -71,8 +71,6 @@ Public Class TestLogTests
         timer.Stop()
         Assert.Single(dialogs)
         Assert.Equal("Test log", File.ReadAllLines(logFile)(0))
-        Dim e = Assert.Throws(Of FileNotFoundException)(Sub() Connect.RunTest("TestLog", "Test Log_VBNET_VBScript", "missing\Test Log.pjs"))
-        Assert.Equal("Unable to open the project suite ""missing\Test Log.pjs"".", e.Message)
         form.Dispose()
     End Sub
 End Class

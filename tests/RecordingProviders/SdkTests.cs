@@ -5,10 +5,11 @@ using Xunit;
 
 public class SdkTests
 {
+    public SdkTests() => Environment.SetEnvironmentVariable("TC_PROVIDER_PARAMETERS", "Mode=Fast");
+
     [Fact]
     public void ProviderCallsReachTheHost()
     {
-        Environment.SetEnvironmentVariable("TC_PROVIDER_PARAMETERS", "Mode=Fast");
         Assert.Equal(new[] {
             "SampleRecordingProvider attached to Button",
             "CC_CallMethodEvent CC_MemberName=Open, CC_Argument0=file.txt, CC_Argument1=3",
@@ -25,7 +26,6 @@ public class SdkTests
             "Drag 1, 2 to 30, 40, mbRight, skNoShift",
             "Keys abc[Enter]",
             "MouseWheel -3, skAlt" }, ScenarioRun.Lines("Sdk"));
-        Assert.Equal("Fast", new Host().GetParameter("Mode"));
     }
 
     [Fact]
@@ -34,6 +34,7 @@ public class SdkTests
         var host = new Host();
         var provider = new SampleRecordingProvider();
         host.AttachRecording(provider, new object());
+        Assert.Equal("Fast", provider.GetParameter("Mode"));
         provider.RecordMethodCall("Resize", 1, 2, 3, 4, 5, 6, 7);
         Assert.StartsWith("CC_CallMethodEvent CC_MemberName=Resize, CC_Argument0=1, CC_Argument1=2, CC_Argument2=3, CC_Argument3=4, CC_Argument4=5, CC_Argument5=6, {7b1e2f46-", host.Lines[1]);
     }
