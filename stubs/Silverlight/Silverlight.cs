@@ -518,6 +518,9 @@ namespace System.Windows.Controls
         public SelectionChangedEventArgs(IList removedItems, IList addedItems) { RemovedItems = removedItems; AddedItems = addedItems; }
         public IList AddedItems { get; }
         public IList RemovedItems { get; }
+
+        internal static SelectionChangedEventArgs Dates(DateTime? removed, DateTime? added) =>
+            new SelectionChangedEventArgs(removed.HasValue ? new object[] { removed.Value } : new object[0], added.HasValue ? new object[] { added.Value } : new object[0]);
     }
 
     public class Calendar : Control
@@ -531,9 +534,9 @@ namespace System.Windows.Controls
             set
             {
                 if (selectedDate == value) return;
-                var removed = selectedDate.HasValue ? new object[] { selectedDate.Value } : new object[0];
+                var e = SelectionChangedEventArgs.Dates(selectedDate, value);
                 selectedDate = value;
-                SelectedDatesChanged?.Invoke(this, new SelectionChangedEventArgs(removed, value.HasValue ? new object[] { value.Value } : new object[0]));
+                SelectedDatesChanged?.Invoke(this, e);
             }
         }
     }
@@ -549,9 +552,9 @@ namespace System.Windows.Controls
             set
             {
                 if (selectedDate == value) return;
-                var removed = selectedDate.HasValue ? new object[] { selectedDate.Value } : new object[0];
+                var e = SelectionChangedEventArgs.Dates(selectedDate, value);
                 selectedDate = value;
-                SelectedDateChanged?.Invoke(this, new SelectionChangedEventArgs(removed, value.HasValue ? new object[] { value.Value } : new object[0]));
+                SelectedDateChanged?.Invoke(this, e);
             }
         }
     }
