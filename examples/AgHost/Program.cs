@@ -202,8 +202,11 @@ public static class AgHostExample
         return children;
     }
 
-    public static FensaRex.TestComplete.AgAgent.UI.UIElementWrapper Find(string name) =>
-        Children(null).Concat(Children(null).SelectMany(Children)).First(c => c.GetName() == name);
+    public static FensaRex.TestComplete.AgAgent.UI.UIElementWrapper Find(string name)
+    {
+        var top = Children(null);
+        return top.Concat(top.SelectMany(Children)).First(c => c.GetName() == name);
+    }
 
     public static void Tree()
     {

@@ -28,7 +28,8 @@ namespace TestComplete
             {
                 string name = entry.Trim();
                 int dot = name.LastIndexOf('.');
-                Type type = Classes.FirstOrDefault(t => t.Name == name.Substring(0, Math.Max(dot, 0)) || t.FullName == name.Substring(0, Math.Max(dot, 0)));
+                string className = name.Substring(0, Math.Max(dot, 0));
+                Type type = Classes.FirstOrDefault(t => t.Name == className || t.FullName == className);
                 MethodInfo method = type?.GetMethod(name.Substring(dot + 1), BindingFlags.Public | BindingFlags.Instance, null, Type.EmptyTypes, null);
                 if (method == null) { lines.Add(name + ": failed: not a registered unit test"); continue; }
                 try
