@@ -1,7 +1,8 @@
 // Stand-in for the test tool as seen by connected programs (the test tool is a host program, not
 // rebuilt). Connect hands out its objects; they keep a real test log (entries, folders, nodes,
-// counters, pictures), the names a program registers and the project suite a run opened. Callers
-// reach the objects late-bound, so member names match without regard to case.
+// counters, pictures; each entry is printed when posted), the names a program registers and the
+// project suite a run opened. Callers reach the objects late-bound, so member names match without
+// regard to case.
 // Settings: TC_PLUGINS (';'-separated plug-in names that count as installed), TC_LOG (the log file
 // written when a test stops; pictures are saved beside it; default <temp>/tc-log/log.txt).
 using System;
@@ -205,6 +206,7 @@ namespace FensaRex.TestComplete
             else if (p5 != null || p6 != null)
                 entry.Attributes = new LogAttributes { FontColor = p5 == null ? -1 : Convert.ToInt32(p5), BackColor = p6 == null ? -1 : Convert.ToInt32(p6) };
             parent.Children.Add(entry);
+            Console.WriteLine("[" + kind + "] " + entry.Text + (string.IsNullOrEmpty(entry.Extended) ? "" : " | " + entry.Extended));
             return entry;
         }
 
