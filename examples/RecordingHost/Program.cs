@@ -5,6 +5,7 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using FensaRex.TestComplete.CustomControls;
 using FensaRex.TestComplete.RecordingHost;
@@ -30,6 +31,11 @@ public static class Scenarios
             host.DisposeRecording(provider);
         }
     }
+
+    /// <summary>Raises the control's Click or DoubleClick the way WinForms does for a left mouse click at the point.</summary>
+    static void Mouse(Control control, string method, int x, int y) =>
+        typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic)
+            .Invoke(control, new object[] { new MouseEventArgs(MouseButtons.Left, method == "OnDoubleClick" ? 2 : 1, x, y, 0) });
 
     public static readonly Dictionary<string, Action<Host>> All = new Dictionary<string, Action<Host>>
     {
@@ -116,8 +122,13 @@ public static class Scenarios
         ["Syncfusion.TreeViewAdv"] = host =>
         {
             var tree = new TreeViewAdv { PathSeparator = "/" };
-            var child = tree.Add("Root").Add("Child");
-            Record(host, new SyncfusionSupport.TreeViewAdvRecordingProvider(), tree, c => child.Expanded = true, c => child.Expanded = false);
+            var root = tree.Add("Root");
+            var child = root.Add("Child");
+            var options = tree.Add("Options");
+            options.ShowCheckBox = true;
+            Record(host, new SyncfusionSupport.TreeViewAdvRecordingProvider(), tree, c => child.Expanded = true, c => child.Expanded = false,
+                c => Mouse(c, "OnClick", root.Bounds.Left + 4, root.Bounds.Top + 4),
+                c => Mouse(c, "OnDoubleClick", options.Bounds.Left + 6, options.Bounds.Top + 5));
         },
         ["Syncfusion.XPToolBar"] = host =>
         {

@@ -1,10 +1,13 @@
 // Stand-in for the Syncfusion WinForms controls (a vendor suite that can't be had here): controls
 // and argument/handler types under the vendor's full names, with only the events, properties and
 // argument types that the recording providers of 002 hook and read. Each control raises its event
-// when its state really changes.
+// when its state really changes; the tree lays its visible nodes out in rows and finds the node at
+// a point.
 using System;
 using System.Collections;
+using System.Collections.Generic;
 using System.ComponentModel;
+using System.Drawing;
 using System.Windows.Forms;
 
 namespace Syncfusion.ComponentModel
@@ -144,6 +147,25 @@ namespace Syncfusion.Windows.Forms.Tools
         }
 
         public string FullPath => Parent == null ? Text : Parent.FullPath + Tree.PathSeparator + Text;
+        public bool ShowCheckBox { get; set; }
+        public bool ShowOptionButton { get; set; }
+        public Control CustomControl { get; set; }
+        int Level => Parent == null ? 0 : Parent.Level + 1;
+
+        /// <summary>
+        /// The node's row, indented by its level, as wide as its check box or option button and its
+        /// text; empty while the node is hidden.
+        /// </summary>
+        public Rectangle Bounds
+        {
+            get
+            {
+                int row = Tree.VisibleNodes().IndexOf(this);
+                if (row < 0) return Rectangle.Empty;
+                int width = (ShowCheckBox || ShowOptionButton ? TreeViewAdv.ItemHeight : 0) + TextRenderer.MeasureText(Text, Tree.Font).Width;
+                return new Rectangle(Level * TreeViewAdv.Indent, row * TreeViewAdv.ItemHeight, width, TreeViewAdv.ItemHeight);
+            }
+        }
 
         /// <summary>Expanding or collapsing asks the tree first; a handler may cancel it.</summary>
         public bool Expanded
@@ -163,6 +185,7 @@ namespace Syncfusion.Windows.Forms.Tools
 
     public class TreeViewAdv : Control
     {
+        public const int ItemHeight = 16, Indent = 16;
         public string PathSeparator { get; set; } = "\\";
         public ArrayList Nodes { get; } = new ArrayList();
         public event TreeViewAdvCancelableNodeEventHandler BeforeExpand, BeforeCollapse;
@@ -173,6 +196,24 @@ namespace Syncfusion.Windows.Forms.Tools
             Nodes.Add(node);
             return node;
         }
+
+        /// <summary>The nodes shown, top to bottom: the top nodes and the children of expanded nodes.</summary>
+        internal List<TreeNodeAdv> VisibleNodes()
+        {
+            var rows = new List<TreeNodeAdv>();
+            void Add(ArrayList nodes)
+            {
+                foreach (TreeNodeAdv n in nodes)
+                {
+                    rows.Add(n);
+                    if (n.Expanded) Add(n.Nodes);
+                }
+            }
+            Add(Nodes);
+            return rows;
+        }
+
+        public TreeNodeAdv GetNodeAtPoint(int x, int y) => VisibleNodes().Find(n => n.Bounds.Contains(x, y));
 
         internal bool Allow(TreeNodeAdv node, bool expand)
         {

@@ -24,7 +24,6 @@ public class VendorProviderTests
     [InlineData("Syncfusion.ScrollBarCustomDraw", "CM_ScrollBar_wPosition_Event CM_ScrollBar_Position=15")]
     [InlineData("Syncfusion.TrackBarEx", "CM_TrackBar_wPosition_Event CM_ScrollBar_Position=4")]
     [InlineData("Syncfusion.TabControlAdv", "CM_ClosableTabControl_CloseTab_Event CM_TabControl_TabName=1")]
-    [InlineData("Syncfusion.TreeViewAdv", "CM_TreeView_ExpandItem_Event CM_TreeView_ItemExpanded=True, CM_TreeView_ItemName=Root|Child|CM_TreeView_ExpandItem_Event CM_TreeView_ItemExpanded=False, CM_TreeView_ItemName=Root|Child")]
     [InlineData("Syncfusion.XPToolBar", "TP_SyncfusionXPToolBarItemCheckStateChanged CM_Bar_ItemChecked=True|TP_SyncfusionXPToolBarItemCheckStateChanged CM_Bar_ItemChecked=False")]
     [InlineData("Telerik.RadCalendar", "TP_TelerikRadCalendarDateChangedEvent TP_CalendarSelectedDate=07/04/2026 00:00:00")]
     [InlineData("Telerik.RadCheckBox", "TP_RadCheckBoxStateChanged_Event CM_CheckBox_Checked=1|TP_RadCheckBoxStateChanged_Event CM_CheckBox_Checked=2")]
@@ -56,5 +55,18 @@ public class VendorProviderTests
         Assert.Contains(" attached to ", lines[0]);
         // Object hash codes differ from run to run.
         Assert.Equal(steps, Regex.Replace(string.Join("|", lines.GetRange(1, lines.Count - 1)), "(?<=[A-Za-z]):-?[0-9]+", ":#"));
+    }
+
+    [Fact]
+    public void TreeViewAdvRecordsTheClickOffsetOnlyInsideCheckBoxNodes()
+    {
+        var lines = ScenarioRun.Lines("Syncfusion.TreeViewAdv");
+        Assert.Equal(new[]
+        {
+            "CM_TreeView_ExpandItem_Event CM_TreeView_ItemExpanded=True, CM_TreeView_ItemName=Root|Child",
+            "CM_TreeView_ExpandItem_Event CM_TreeView_ItemExpanded=False, CM_TreeView_ItemName=Root|Child",
+            "CM_TreeView_ClickItem_Event CM_TreeView_ItemName=Root",
+            "CM_TreeView_DblClickItem_Event CM_TreeView_ItemX=6, CM_TreeView_ItemY=5, CM_TreeView_ItemName=Options",
+        }, lines.GetRange(1, lines.Count - 1));
     }
 }

@@ -18,6 +18,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			// so it can be wrapped to match the event signature.
 			RegisterEvent("BeforeExpand", new EventHandler(OnBeforeExpand), "Syncfusion.Windows.Forms.Tools.TreeViewAdvCancelableNodeEventArgs", "Syncfusion.Windows.Forms.Tools.TreeViewAdvCancelableNodeEventHandler");
 			RegisterEvent("BeforeCollapse", new EventHandler(OnBeforeCollapse), "Syncfusion.Windows.Forms.Tools.TreeViewAdvCancelableNodeEventArgs", "Syncfusion.Windows.Forms.Tools.TreeViewAdvCancelableNodeEventHandler");
+			RegisterEvent("Click", new EventHandler(OnClick));
+			RegisterEvent("DoubleClick", new EventHandler(OnDoubleClick));
 		}
 
 		public void OnBeforeExpand(Object sender, EventArgs e)
