@@ -1,7 +1,7 @@
 // Stand-in for the DevExpress WinForms controls (a vendor suite that can't be had here): WinForms
 // controls and argument/handler types under the vendor's full names, with only the events and
-// properties that the recording providers of 001 hook and read. Each control raises its event when
-// its state really changes.
+// properties that the recording providers of 001 hook and read, and the XtraTreeList TreeList that
+// 018's test editor shows. Each control raises its event when its state really changes.
 using System;
 using System.Collections.Generic;
 using System.Windows.Forms;
