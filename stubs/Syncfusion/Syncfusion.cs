@@ -213,7 +213,13 @@ namespace Syncfusion.Windows.Forms.Tools
             return rows;
         }
 
-        public TreeNodeAdv GetNodeAtPoint(int x, int y) => VisibleNodes().Find(n => n.Bounds.Contains(x, y));
+        /// <summary>The node of the row at y, where its bounds hold the point.</summary>
+        public TreeNodeAdv GetNodeAtPoint(int x, int y)
+        {
+            List<TreeNodeAdv> rows = VisibleNodes();
+            int row = y / ItemHeight;
+            return y >= 0 && row < rows.Count && rows[row].Bounds.Contains(x, y) ? rows[row] : null;
+        }
 
         internal bool Allow(TreeNodeAdv node, bool expand)
         {
