@@ -427,10 +427,15 @@ namespace Hello
 		    process["Close"].Invoke();
 		    // "n" answers the unsaved-changes prompt so the program closes without saving.
 		    Sys["Keys"].Invoke("n"); 
-		    // Polls every 500 ms until the process has exited, so Application.Exit runs only after
-		    // the program is gone.
-		    while ((bool)process["exists"]) 
+		    // Polls every 500 ms, for up to 30 s, until the process has exited, so Application.Exit
+		    // runs only after the program is gone; a program still open then is logged.
+		    for (int waited = 0; (bool)process["exists"]; waited += 500) 
 		    {
+		      if (waited >= 30000)
+		      {
+		        Log["Error"].Invoke("The \"MSPaint\" process did not close.");
+		        break;
+		      }
 		      aqUtils["Delay"].Invoke(500); 
 		    }
 		    

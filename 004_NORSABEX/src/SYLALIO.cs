@@ -247,7 +247,8 @@ namespace NORSABEX
         {
             get
             {
-                return Attachment.Uri.AbsolutePath;
+                // The whole address; an attachment not saved yet has none.
+                return Attachment.Uri == null ? null : Attachment.Uri.AbsoluteUri;
             }
         }
     }
@@ -601,11 +602,12 @@ namespace NORSABEX
             vars.Add("project", ItemType.Project.Name);
             vars.Add("itemtype", ItemType.Name);
 
-            // The server query narrows candidates by the item's current StateChangeDate. Revision
-            // history is then checked to confirm that some revision reached ToState within the
-            // range. The dates are inserted with the local culture's DateTime.ToString(), so the
-            // server must parse that format.
-            Query q = new Query(ItemType.Store, "SELECT [System.Id], [System.WorkItemType], [System.AssignedTo], [System.CreatedBy], [System.Title] FROM WorkItems WHERE [System.TeamProject] = @project AND [System.WorkItemType] = @itemtype AND [Microsoft.VSTS.Common.StateChangeDate] >= '"+From.ToString()+"' AND [Microsoft.VSTS.Common.StateChangeDate] <= '"+To.ToString()+"'", vars, false);
+            // The server query narrows candidates to items whose current StateChangeDate is not
+            // before From (an item may have changed state again after To). Revision history is
+            // then checked to confirm that some revision reached ToState within the range. The
+            // date is inserted with the local culture's DateTime.ToString(), so the server must
+            // parse that format.
+            Query q = new Query(ItemType.Store, "SELECT [System.Id], [System.WorkItemType], [System.AssignedTo], [System.CreatedBy], [System.Title] FROM WorkItems WHERE [System.TeamProject] = @project AND [System.WorkItemType] = @itemtype AND [Microsoft.VSTS.Common.StateChangeDate] >= '"+From.ToString()+"'", vars, false);
 
             // BeginQuery followed at once by EndQuery blocks until the query finishes, so the call
             // is synchronous overall.

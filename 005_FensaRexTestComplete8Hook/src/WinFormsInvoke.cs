@@ -161,9 +161,9 @@ namespace FensaRex.TestComplete8.Hook
 							} finally
 							{
 								// The handles are closed here, even after a timeout, while a
-								// queued ComplexInvoke may still hold them. It then only calls
-								// SetEvent if the provider still holds the object, and ClearObject
-								// has already run by then.
+								// queued ComplexInvoke may still hold them. It only touches them
+								// after it has signalled the start under the provider's lock,
+								// before ClearObject ran, and then this caller waits for evEnd.
 								CloseHandle(evBegin);
 								CloseHandle(evEnd);
 								op.ClearObject();
@@ -194,7 +194,7 @@ namespace FensaRex.TestComplete8.Hook
 				control.BeginInvoke(simpleInvokeDelegate, new object[] {events, func, data});
 			} else
 			{
-				SimpleInvoke(events, func, data);
+				SimpleInvokeAsync(events, func, data);
 			}
 		}
 
@@ -215,15 +215,19 @@ namespace FensaRex.TestComplete8.Hook
 		private void ComplexInvoke(ObjectProvider op, Int64 func, Int64 data, IntPtr evBegin, IntPtr evEnd)
 		{
 			// A null object means the caller has already given up on this request after its
-			// timeout.
-			object methods = op.GetObject();
+			// timeout. The object is fetched and the start signalled under the provider's lock,
+			// so a caller that clears it either sees the start or makes this call skip; the
+			// caller then waits on evEnd without a time limit.
+			object methods;
+			lock (op)
+			{
+				methods = op.GetObject();
+				if (methods != null)
+					SetEvent(evBegin);
+			}
 			if (methods != null) {
 				try
 				{
-					// Signals the start before the call so the waiting caller sees the start even
-					// when the native call runs long. The caller then waits on evEnd without a
-					// time limit.
-					SetEvent(evBegin);
 					try
 					{
 						SimpleInvoke(methods, func, data);

@@ -107,6 +107,10 @@ namespace TC8
             {
                 AddLogItem(new TCLogItem(ex.Message, TCLogItemType.itError));
             }
+            finally
+            {
+                NewProcess.Dispose();
+            }
             return false;
         }
 

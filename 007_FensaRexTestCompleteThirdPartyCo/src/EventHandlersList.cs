@@ -174,9 +174,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls
         EventInfo event_info = event_helper.obj.GetType().GetEvent(event_helper.name);
         event_info.RemoveEventHandler(event_helper.obj, event_helper.handler);
       }
-      // Registrations are cleared, so a provider instance needs RegisterEvent again before another
-      // attach.
-      m_delegates.Clear();
+      // The attached entries are forgotten; the registrations stay for another attach.
+      m_attached_delegates.Clear();
     }
 
     /// <summary>
@@ -230,6 +229,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls
         }
 
         Type targetType = FindType(nonGenericPart);
+        if (targetType == null)
+        {
+          return null;
+        }
         Type[] genericParameters = new Type[genericPart.Length];
         for (int j = 0; j < genericPart.Length; ++j)
         {

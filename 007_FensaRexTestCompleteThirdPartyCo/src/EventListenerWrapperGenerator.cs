@@ -15,6 +15,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
     private TypeBuilder m_type_builder;
     private FieldBuilder m_record_provider_field;
     private Type m_event_listener_type;
+    private readonly System.Collections.Generic.HashSet<string> m_defined_methods = new System.Collections.Generic.HashSet<string>();
 
     private readonly string m_listener_type_name;
     public string ListenerTypeName
@@ -68,6 +69,12 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 
       // we can't create methods after type was created and we can't re-create type
       if (m_event_listener_type != null)
+      {
+        return;
+      }
+
+      // A handler registered for several events of one arguments type gets one method.
+      if (!m_defined_methods.Add(read_delegate.Method.Name + "(" + event_args_type.FullName + ")"))
       {
         return;
       }

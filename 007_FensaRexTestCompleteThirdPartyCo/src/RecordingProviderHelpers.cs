@@ -8,27 +8,37 @@ namespace FensaRex.TestComplete.ThirdPartyControls
   public class RecordingProviderHelpers
   {      
     /// <summary>
-    /// Returns the first match across loaded assemblies, or null; exceptions during lookup are
-    /// swallowed and also give null.
+    /// Returns the first match across loaded assemblies, or null; an assembly that throws during
+    /// lookup is passed over. A name with an assembly part is resolved by the runtime.
     /// </summary>
     public static Type FindType(string TypeName)
     {
       Type type = null;
-      try
+      AppDomain domain = AppDomain.CurrentDomain;
+      Assembly[] assemblies = domain.GetAssemblies();
+      foreach (Assembly a in assemblies)
       {
-        AppDomain domain = AppDomain.CurrentDomain;
-        Assembly[] assemblies = domain.GetAssemblies();
-        foreach (Assembly a in assemblies)
+        try
         {
           type = a.GetType(TypeName, false);
-          if (type != null)
-          {
-            break;
-          }
+        }
+        catch
+        {
+        }
+        if (type != null)
+        {
+          break;
         }
       }
-      catch
+      if (type == null && TypeName.IndexOf(',') != -1)
       {
+        try
+        {
+          type = Type.GetType(TypeName, false);
+        }
+        catch
+        {
+        }
       }
 
       return type;

@@ -73,7 +73,8 @@ namespace FensaRex.TestComplete8.Hook
             {
                 var aux_struct = new AuxiliaryStruct();
                 aux_struct._delegate = delegat;
-                aux_struct._event = new ManualResetEvent(false);
+                // Closed when this attempt ends; an aborted call never reaches it.
+                using var wait_event = aux_struct._event = new ManualResetEvent(false);
                 aux_struct._parameters = parameters;
 
                 // The delegate is run through InvokeDelegate so the event is signalled when it
@@ -120,10 +121,16 @@ namespace FensaRex.TestComplete8.Hook
 
         private static void InvokeDelegate(AuxiliaryStruct auxStruct)
         {
-            // An exception from the target is raised on the dispatcher thread, so the event is
-            // never set; a caller blocked in WaitOne stays blocked.
-            auxStruct._result = auxStruct._delegate.DynamicInvoke(auxStruct._parameters);
-            auxStruct._event.Set();
+            // An exception from the target is raised on the dispatcher thread; the event is set
+            // all the same, so a caller blocked in WaitOne goes on (with a null result).
+            try
+            {
+                auxStruct._result = auxStruct._delegate.DynamicInvoke(auxStruct._parameters);
+            }
+            finally
+            {
+                auxStruct._event.Set();
+            }
         }
 
         [ComVisible(false)]

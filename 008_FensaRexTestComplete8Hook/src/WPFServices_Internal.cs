@@ -1086,7 +1086,7 @@ namespace FensaRex.TestComplete8.Hook
           // Null and empty text are treated alike here.
           if( string.IsNullOrEmpty( objText ) )
           {
-            if( !string.IsNullOrEmpty( objText2 ) )
+            if( string.IsNullOrEmpty( objText2 ) )
               return false;
           }
           else
@@ -1878,9 +1878,10 @@ namespace FensaRex.TestComplete8.Hook
           if( !( type.IsSubclassOf( rule._objectType ) ) && 
                 ( type != rule._objectType ) )
             continue;
-
-          appropriateType = true;
         }
+        // A rule without an object type applies to every type, so the type is not cached as
+        // one that no rule fits.
+        appropriateType = true;
 
         if( rule._templatedParentType == null ||
             templatedParentType.IsSubclassOf( rule._templatedParentType ) ||

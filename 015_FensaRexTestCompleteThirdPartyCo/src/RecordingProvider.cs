@@ -199,9 +199,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 event_descr.obj.GetType().GetEvent(event_descr.name).RemoveEventHandler(event_descr.obj, event_descr.handler);
             }
 
-            // This clears only the registrations. m_attached_delegates keeps its entries, so a
-            // later detach runs over the same entries again.
-            m_delegates.Clear();
+            // The attached entries are forgotten; the registrations stay for another attach.
+            m_attached_delegates.Clear();
         }
 
         /// <summary>
@@ -260,6 +259,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 }
 
                 Type type = FindType(genericTypeName);
+                if (type == null)
+                {
+                    return null;
+                }
                 Type[] argTypes = new Type[genericAgrs.Length];
                 for (int i = 0; i < genericAgrs.Length; i++)
                 {
@@ -267,8 +270,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 }
 
                 object[] Params = new object[] { argTypes };
-                // This calls MakeGenericType through reflection on the runtime Type. If the open
-                // type was not found, type is null and this line throws.
+                // This calls MakeGenericType through reflection on the runtime Type.
                 Type typeT = type.GetType();
                 MethodInfo methodInfo = typeT.GetMethod("MakeGenericType");
                 Type genericHashSetType = (Type)methodInfo.Invoke(type, Params);
@@ -299,6 +301,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
         private TypeBuilder m_type_builder;
         private FieldBuilder m_record_provider_field;
         private Type m_event_listener_type;
+        private readonly System.Collections.Generic.HashSet<string> m_defined_methods = new System.Collections.Generic.HashSet<string>();
         private readonly String m_listener_type_name;
 
         public String ListenerTypeName
@@ -345,6 +348,12 @@ namespace FensaRex.TestComplete.ThirdPartyControls
             if (m_event_listener_type != null)
             {
                 return;        // when this method is called after CreateType() throws exception
+            }
+
+            // A handler registered for several events of one arguments type gets one method.
+            if (!m_defined_methods.Add(read_delegate.Method.Name + "(" + event_args_type.FullName + ")"))
+            {
+                return;
             }
 
             Type[] param_types = new Type[] { typeof(Object), event_args_type };
@@ -400,27 +409,38 @@ namespace FensaRex.TestComplete.ThirdPartyControls
     public class RecordingProviderHelpers
     {
         /// <summary>
-        /// Same search as EventHandlersList.FindType but without generic support. Exceptions are
-        /// suppressed, and null is returned when the type is not found.
+        /// Same search as EventHandlersList.FindType but without generic support. An assembly that
+        /// throws is passed over, a name with an assembly part is resolved by the runtime, and null
+        /// is returned when the type is not found.
         /// </summary>
         public static Type FindType(String TypeName)
         {
             Type t = null;
-            try
+            AppDomain domain = AppDomain.CurrentDomain;
+            Assembly[] assemblyes = domain.GetAssemblies();
+            foreach (Assembly assembly in assemblyes)
             {
-                AppDomain domain = AppDomain.CurrentDomain;
-                Assembly[] assemblyes = domain.GetAssemblies();
-                foreach (Assembly assembly in assemblyes)
+                try
                 {
                     t = assembly.GetType(TypeName, false);
-                    if (t != null)
-                    {
-                        break;
-                    }
+                }
+                catch
+                {
+                }
+                if (t != null)
+                {
+                    break;
                 }
             }
-            catch
+            if (t == null && TypeName.IndexOf(',') != -1)
             {
+                try
+                {
+                    t = Type.GetType(TypeName, false);
+                }
+                catch
+                {
+                }
             }
 
             return t;

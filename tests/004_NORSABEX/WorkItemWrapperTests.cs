@@ -84,10 +84,11 @@ public class WorkItemWrapperTests
         File.WriteAllText(file, "error 500");
         Assert.Null(item.Attachments.Add(file + ".missing", "none"));
         TFSAttachment attachment = item.Attachments.Add(file, "server log");
+        Assert.Null(attachment.URI);
         Assert.True(item.Save());
         Assert.Equal(Path.GetFileName(file), item.Attachments[0].Name);
         Assert.Equal("server log", attachment.Comment);
-        Assert.Equal(new Uri(url).AbsolutePath + "/Attachments/1/" + Path.GetFileName(file), attachment.URI);
+        Assert.Equal(url + "/Attachments/1/" + Path.GetFileName(file), attachment.URI);
     }
 
     [Fact]
@@ -113,5 +114,11 @@ public class WorkItemWrapperTests
         Assert.Equal("1\r\n", bug.GetIdsForItemsByHistory(DateTime.Now.AddHours(-1), DateTime.Now.AddHours(1), "Resolved"));
         Assert.Equal("", bug.GetIdsForItemsByHistory(DateTime.Now.AddDays(-2), DateTime.Now.AddDays(-1), "Resolved"));
         Assert.Equal("", bug.GetIdsForItemsByHistory(DateTime.Now.AddHours(-1), DateTime.Now.AddHours(1), "Closed"));
+        // Closed after the range ends: it still entered Resolved within it.
+        DateTime to = DateTime.Now;
+        System.Threading.Thread.Sleep(1100);
+        resolved.Fields.GetByName("State").CurrentValue = "Closed";
+        resolved.Save();
+        Assert.Equal("1\r\n", bug.GetIdsForItemsByHistory(to.AddHours(-1), to, "Resolved"));
     }
 }

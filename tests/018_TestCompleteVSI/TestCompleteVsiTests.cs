@@ -64,6 +64,9 @@ public class TestCompleteVsiTests
         tree.FocusedNode = tree.Nodes[0].Nodes[1];
         VsiHostExample.Input(tree, "OnKeyDown", new KeyEventArgs(Keys.Space));
         Assert.Equal("Main <suite> unchecked, Login unchecked, Checkout checked", VsiHostExample.StateImages(editor));
+        tree.FocusedNode = null;
+        VsiHostExample.Input(tree, "OnKeyDown", new KeyEventArgs(Keys.Space));
+        Assert.Equal("Main <suite> unchecked, Login unchecked, Checkout checked", VsiHostExample.StateImages(editor));
         ((RadioButton)editor.Controls.Find("testExecuteRB", true)[0]).Checked = true;
         Assert.Equal(TCClientApp.TestExecute, test.ClientApp);
         form.Close();

@@ -32,6 +32,21 @@ public class MicrosoftControlsTests
         Assert.Single(host.Lines);
     }
 
+    public class SelectionChangedArgs : System.EventArgs
+    {
+        public object[] AddedItems { get; set; }
+    }
+
+    [Fact]
+    public void WpfToolkitDateProvidersPassOverAClearedDate()
+    {
+        var cleared = new SelectionChangedArgs { AddedItems = new object[0] };
+        var calendar = new WPFTookitCalendarRecordingProvider();
+        calendar.OnSelectedDateChanged(calendar, cleared);
+        var picker = new WPFTookitDatePickerRecordingProvider();
+        picker.OnSelectedDateChanged(picker, cleared);
+    }
+
     [Fact]
     public void RadioButtonActionsReadAndSetChecked()
     {

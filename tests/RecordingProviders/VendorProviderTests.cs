@@ -69,4 +69,16 @@ public class VendorProviderTests
             "CM_TreeView_DblClickItem_Event CM_TreeView_ItemX=6, CM_TreeView_ItemY=5, CM_TreeView_ItemName=Options",
         }, lines.GetRange(1, lines.Count - 1));
     }
+
+    [Fact]
+    public void TreeViewAdvRecordsNoClickOnEmptySpace()
+    {
+        var host = new FensaRex.TestComplete.RecordingHost.Host();
+        var tree = new Syncfusion.Windows.Forms.Tools.TreeViewAdv();
+        tree.Add("Root");
+        var provider = new FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport.TreeViewAdvRecordingProvider();
+        host.AttachRecording(provider, tree);
+        provider.OnClick(tree, new System.Windows.Forms.MouseEventArgs(System.Windows.Forms.MouseButtons.Left, 1, 5, 500, 0));
+        Assert.Single(host.Lines);
+    }
 }

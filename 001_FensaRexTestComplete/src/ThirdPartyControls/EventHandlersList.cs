@@ -193,9 +193,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls
             {
                 ed.obj.GetType().GetEvent( ed.name ).RemoveEventHandler( ed.obj, ed.handler );
             }
-            // Clears the registrations, so attaching again after detaching registers no events
-            // unless RegisterEvent is called again.
-            m_delegates.Clear();
+            // Forgets what was attached; the registrations stay, so the provider can be attached
+            // again.
+            m_attached_delegates.Clear();
         }
         /// <summary>
         /// Value type: copies in foreach and assignment never alias the stored entry.
@@ -270,6 +270,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                     argNames[0] = typeName.Substring(bracketIndex+1, typeName.IndexOf('>') - bracketIndex -1);
                 }
                 Type tBase= FindType(outerTypeName);
+                if (tBase == null) return null;
                 // Build array of generic type arg types.
                 Type[] typeArgs= new Type[ argNames.Length];
                 for( int i=0; i< argNames.Length; ++i)
@@ -279,8 +280,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 
                 // And use reflection to make the generic type.
                 object[] objArgs= { typeArgs };
-                // MakeGenericType is called through reflection on the resolved Type; a null tBase
-                // throws here.
+                // MakeGenericType is called through reflection on the resolved Type.
                 Type tMake= tBase.GetType().GetMethod("MakeGenericType").Invoke(tBase, objArgs) as Type;
                 return tMake;
             }

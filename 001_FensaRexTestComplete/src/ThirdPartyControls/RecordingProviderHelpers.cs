@@ -20,25 +20,36 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 		/// <returns>The requested type if found; otherwise null.</returns>
 		public static Type FindType(string TypeName)
 		{
-			// Returns null if no loaded assembly has the type or if searching throws.
+			// Returns null if no loaded assembly has the type; an assembly that throws is passed
+			// over.
 			Type t = null;
-			try
-			{
-				// Get the loaded assemblies.
-				AppDomain MyDomain = AppDomain.CurrentDomain;
-				Assembly[] AssembliesLoaded = MyDomain.GetAssemblies();
+			// Get the loaded assemblies.
+			AppDomain MyDomain = AppDomain.CurrentDomain;
+			Assembly[] AssembliesLoaded = MyDomain.GetAssemblies();
 
-				// Find the Type
-				foreach( Assembly a in AssembliesLoaded)
+			// Find the Type
+			foreach( Assembly a in AssembliesLoaded)
+			{
+				try
 				{
 					// False makes GetType return null instead of throwing for a missing type.
 					t=a.GetType(TypeName, false);
-					if(t!=null) 
-						break;
 				}
+				catch
+				{}
+				if(t!=null) 
+					break;
 			}
-			catch
-			{}
+			// A name with an assembly part is resolved by the runtime.
+			if (t == null && TypeName.IndexOf(',') != -1)
+			{
+				try
+				{
+					t = Type.GetType(TypeName, false);
+				}
+				catch
+				{}
+			}
 			return t;
 		}
 

@@ -136,14 +136,14 @@ namespace FensaRex.TestComplete.ThirdPartyControls {
         }
 
         /// <summary>
-        /// Removes every handler hooked so far, then clears the registrations, so attaching again
-        /// after this hooks nothing.
+        /// Removes every handler hooked so far and forgets them; the registrations stay, so the
+        /// provider can be attached again.
         /// </summary>
         public override void DetachFromControlEvents() {
             foreach(EventHandlerDescription descr in m_attached_delegates) {
                 descr.obj.GetType().GetEvent(descr.name).RemoveEventHandler(descr.obj, descr.handler);
             }
-            m_delegates.Clear();
+            m_attached_delegates.Clear();
         }
         
         /// <summary>
@@ -188,6 +188,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls {
                     types[0] = typeName.Substring(index + 1, typeName.IndexOf('>') - index - 1);
                 }
                 Type generic = FindType(genericTypeName);
+                if(generic == null) {
+                    return null;
+                }
                 Type[] generic_types = new Type[types.Length];
                 for(int i = 0; i < types.Length; i++) {
                     generic_types.SetValue(FindType(types[i]), i);
@@ -222,6 +225,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls {
         private TypeBuilder m_type_builder;
         private FieldBuilder m_record_provider_field;
         private Type m_event_listener_type;
+        private readonly System.Collections.Generic.HashSet<string> m_defined_methods = new System.Collections.Generic.HashSet<string>();
         
         public EventListenerWrapperGenerator(string listener_type_name) {
             m_listener_type_name = listener_type_name;
@@ -256,6 +260,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls {
                 return;
             }
             if(m_event_listener_type != null) {
+                return;
+            }
+            // A handler registered for several events of one arguments type gets one method.
+            if(!m_defined_methods.Add(read_delegate.Method.Name + "(" + event_args_type.FullName + ")")) {
                 return;
             }
             Type[] parameter_types = new Type[] { typeof(object), event_args_type };
@@ -307,21 +315,27 @@ namespace FensaRex.TestComplete.ThirdPartyControls {
     
     public class RecordingProviderHelpers {
         /// <summary>
-        /// Same lookup as EventHandlersList.FindType for non-generic names. Any exception is
-        /// swallowed and returns null.
+        /// Same lookup as EventHandlersList.FindType for non-generic names. An assembly that throws
+        /// is passed over; a name with an assembly part is resolved by the runtime.
         /// </summary>
         public static Type FindType(string TypeName) {
             Type type = null;
-            try {
-                AppDomain domain = AppDomain.CurrentDomain;
-                Assembly[] assembles = domain.GetAssemblies();
-                foreach(Assembly assemble in assembles) {
+            AppDomain domain = AppDomain.CurrentDomain;
+            Assembly[] assembles = domain.GetAssemblies();
+            foreach(Assembly assemble in assembles) {
+                try {
                     type = assemble.GetType(TypeName, false);
-                    if(type != null) {
-                        break;
-                    }
+                } catch {
                 }
-            } catch {
+                if(type != null) {
+                    break;
+                }
+            }
+            if(type == null && TypeName.IndexOf(',') != -1) {
+                try {
+                    type = Type.GetType(TypeName, false);
+                } catch {
+                }
             }
             return type;
         }

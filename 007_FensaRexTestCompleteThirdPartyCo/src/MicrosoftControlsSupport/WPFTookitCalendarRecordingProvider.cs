@@ -30,11 +30,13 @@ namespace FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport
         Object lvalue = lengthProperty.GetValue(pvalue, null);
 
         int length = (int)lvalue;
+        // A deselection adds nothing, so there is no new date to record.
+        if (length == 0)
+          return;
 
         Object[] array = (Object[])pvalue;
 
-        // Only the last added date is recorded, e.g. with three dates added, index 2; an empty
-        // array throws here.
+        // Only the last added date is recorded, e.g. with three dates added, index 2.
         DateTime newDateTime = (DateTime)array[length - 1];
 
         FensaRex.TestComplete.CustomControls.IRecordingEvent recordingEvent =

@@ -29,12 +29,14 @@ namespace FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport
         Object lvalue = lengthProperty.GetValue(pvalue, null);
 
         int length = (int)lvalue;
+        // A cleared date adds nothing, so there is no new date to record.
+        if (length == 0)
+          return;
 
         // The cast requires AddedItems to be an object array.
         Object[] array = (Object[])pvalue;
 
-        // The last added item is taken as the new date; an empty selection, such as a cleared
-        // date, throws here.
+        // The last added item is taken as the new date.
         DateTime newDateTime = (DateTime)array[length - 1];
 
         FensaRex.TestComplete.CustomControls.IRecordingEvent recordingEvent =

@@ -118,7 +118,8 @@ namespace FensaRex.TestComplete.AgAgent.Core
 				StreamResourceInfo stream = Application.GetResourceStream( new Uri( assemblyPart.Source, UriKind.Relative ) );
 				// Loads another copy of the part from the package stream, so its Assembly object
 				// may differ from the one the application already runs.
-				retval = ( new AssemblyPart() ).Load( stream.Stream );
+				using( stream.Stream )
+					retval = ( new AssemblyPart() ).Load( stream.Stream );
 			}
 			catch // prevent whole application from hanging
 			{ }

@@ -107,7 +107,8 @@ namespace FensaRex.TestComplete.AgAgent.Core
 			if( !sync )
 				return SyncInvokeResult.CreateNonTimeouted( toCall.DynamicInvoke( args ) );
 
-			DelegateExecution de = new DelegateExecution( toCall, args );
+			// Disposed on return, which closes its two wait handles.
+			using DelegateExecution de = new DelegateExecution( toCall, args );
 
 			syncDispatcher.BeginInvoke( doSyncInvoke, de );
 			Thread.Sleep( 0 );
@@ -122,12 +123,19 @@ namespace FensaRex.TestComplete.AgAgent.Core
 				return SyncInvokeResult.CreateNonTimeouted( de.Retval );
 			}
 			// Cancels a call still queued; Start checks toCall under the same lock, so either it
-			// runs fully or not at all.
+			// runs fully or not at all. One that started meanwhile has finished once Stop returns,
+			// and its result counts.
 			de.Stop();
+			if( de.WaitStarted( 0 ) )
+			{
+				if( de.Exception != null )
+					throw de.Exception;
+				return SyncInvokeResult.CreateNonTimeouted( de.Retval );
+			}
 			return SyncInvokeResult.CreateTimeouted();
 		}
 
-		private class DelegateExecution
+		private class DelegateExecution : IDisposable
 		{
 			private Delegate toCall;
 			private object[] args;
@@ -196,6 +204,12 @@ namespace FensaRex.TestComplete.AgAgent.Core
 					toCall = null;
 					args = null;
 				}
+			}
+
+			public void Dispose()
+			{
+				startedFlag.Close();
+				completedFlag.Close();
 			}
 		}
 	}

@@ -56,8 +56,8 @@ namespace FensaRex.TestComplete.AgAgent.UI
 				Popup topPopup = topRenderingComponent as Popup;
                 topRenderingComponent = Popup_Child(topPopup);
 
-                dx = topPopup.HorizontalOffset;
-                dy = topPopup.VerticalOffset;
+                dx = Popup_HorizontalOffset(topPopup);
+                dy = Popup_VerticalOffset(topPopup);
 			}
 
 			FrameworkElement frameworkElement = (FrameworkElement)self;
@@ -100,10 +100,10 @@ namespace FensaRex.TestComplete.AgAgent.UI
             if (applyZoomFactor)
             {
                 double z = ApplicationAgent.Application_Host_Content_ZoomFactor(Application.Current);
-                return new Rect(self.HorizontalOffset * z, self.VerticalOffset * z, 0, 0);
+                return new Rect(Popup_HorizontalOffset(self) * z, Popup_VerticalOffset(self) * z, 0, 0);
             }
             else
-                return new Rect(self.HorizontalOffset, self.VerticalOffset, 0, 0);
+                return new Rect(Popup_HorizontalOffset(self), Popup_VerticalOffset(self), 0, 0);
         }
 
         private static double Min(double a, double b, double c, double d)
@@ -414,6 +414,34 @@ namespace FensaRex.TestComplete.AgAgent.UI
 			return SyncAgent.NeedSyncInvoke(self) ? 
 			       (UIElement) SyncAgent.SyncInvokeSmallTimeout(self, doPopup_Child, self) :
 			       DoPopup_Child(self);
+		}
+
+		private static double DoPopup_HorizontalOffset(Popup self)
+		{
+			return self.HorizontalOffset;
+		}
+		
+		private delegate double DelegatePopup_HorizontalOffset(Popup self);
+		private static DelegatePopup_HorizontalOffset doPopup_HorizontalOffset = DoPopup_HorizontalOffset;
+		static internal double Popup_HorizontalOffset(Popup self)
+		{
+			return SyncAgent.NeedSyncInvoke(self) ? 
+			       (double) SyncAgent.SyncInvokeSmallTimeout(self, doPopup_HorizontalOffset, self) :
+			       DoPopup_HorizontalOffset(self);
+		}
+
+		private static double DoPopup_VerticalOffset(Popup self)
+		{
+			return self.VerticalOffset;
+		}
+		
+		private delegate double DelegatePopup_VerticalOffset(Popup self);
+		private static DelegatePopup_VerticalOffset doPopup_VerticalOffset = DoPopup_VerticalOffset;
+		static internal double Popup_VerticalOffset(Popup self)
+		{
+			return SyncAgent.NeedSyncInvoke(self) ? 
+			       (double) SyncAgent.SyncInvokeSmallTimeout(self, doPopup_VerticalOffset, self) :
+			       DoPopup_VerticalOffset(self);
 		}
 
 		private static bool DoControl_IsEnabled(Control self)

@@ -373,26 +373,32 @@ namespace Orders
 		  	}
 			
 			string line;
-			foreach (Order order in this)
+			try
 			{
-				line = "";
-				line += order.Name;					line += "\t";
-				// Every order needs a Product here, or this line throws.
-				line += order.Product.Name;			line += "\t";
-				line += order.Quantity;				line += "\t";
-				line += order.Date.ToOADate();		line += "\t";
-				line += order.Street;				line += "\t";
-				line += order.City;					line += "\t";
-				line += order.State;				line += "\t";
-				line += order.Zip;					line += "\t";
-				line += order.Card;					line += "\t";
-				line += order.CardNo;				line += "\t";
-				line += order.ExpDate.ToOADate();
+				foreach (Order order in this)
+				{
+					line = "";
+					line += order.Name;					line += "\t";
+					// Every order needs a Product here, or this line throws.
+					line += order.Product.Name;			line += "\t";
+					line += order.Quantity;				line += "\t";
+					line += order.Date.ToOADate();		line += "\t";
+					line += order.Street;				line += "\t";
+					line += order.City;					line += "\t";
+					line += order.State;				line += "\t";
+					line += order.Zip;					line += "\t";
+					line += order.Card;					line += "\t";
+					line += order.CardNo;				line += "\t";
+					line += order.ExpDate.ToOADate();
 				
-                file.WriteLine(line);
+                    file.WriteLine(line);
+				}
 			}
-                    
-			file.Close();
+			finally
+			{
+				// Closed also when a line throws, so the file is not left open.
+				file.Close();
+			}
 			_modified = false;
 			return true;
 		}
@@ -420,6 +426,14 @@ namespace Orders
 		protected override void InsertItem(int  index, Order item) 
 		{
 			base.InsertItem(index, item);
+			item.PropertyChanged += new PropertyChangedEventHandler(OnItemPropertyChanged);
+		}
+		
+		protected override void SetItem(int  index, Order item)
+		{
+			// The replaced order stops marking the list, the new one starts.
+			this[index].PropertyChanged -= new PropertyChangedEventHandler(OnItemPropertyChanged);
+			base.SetItem(index, item);
 			item.PropertyChanged += new PropertyChangedEventHandler(OnItemPropertyChanged);
 		}
 		

@@ -138,7 +138,7 @@ namespace TestComplete.VSI.Tests
 
 		/// <summary>
 		/// Counts connections in the process that obtained a server. Dispose tears down only when
-		/// this drops to zero.
+		/// this drops to zero. Changed through Interlocked, as the finalizer thread changes it too.
 		/// </summary>
 		static int comObjectRefCount = 0;
 
@@ -200,7 +200,7 @@ namespace TestComplete.VSI.Tests
 
 			if (comServer != null)
 			{
-				comObjectRefCount++;
+				System.Threading.Interlocked.Increment(ref comObjectRefCount);
 
 				try
 				{
@@ -208,9 +208,11 @@ namespace TestComplete.VSI.Tests
 					baseManager = comManager.Manager;
 
 					// On a failed licence check, only an instance started here is quit. The filter
-					// is revoked and every reference taken so far is released.
+					// is revoked, every reference taken so far is released and the connection no
+					// longer counts.
 					if (!CheckRegistration(baseManager, product))
 					{
+						System.Threading.Interlocked.Decrement(ref comObjectRefCount);
 						System.Runtime.InteropServices.Marshal.ReleaseComObject(baseManager);
 
 						baseManager = null;
@@ -251,6 +253,10 @@ namespace TestComplete.VSI.Tests
 				}
 				catch
 				{
+					// Releases what was taken, lowers the count and quits a server started here,
+					// as Dispose does; the connector can still try another product.
+					Dispose(true);
+					disposed = false;
 					return false;
 				}
 			}
@@ -263,18 +269,16 @@ namespace TestComplete.VSI.Tests
 		/// <summary>
 		/// Dispose and the finalizer share this path. The integration use count is decremented
 		/// first, so cc is known before Quit is decided. Managers are released before comManager
-		/// and comServer.
+		/// and comServer. Only a connection that counted lowers the count, and only the last one
+		/// quits the server and revokes the filter.
 		/// </summary>
 		void Dispose(bool disposing)
 		{
 			if (!disposed)
 			{
-				TestCompleteConnector.comObjectRefCount--;
-
-				if (comObjectRefCount > 0)
-				{
-					return;
-				}
+				bool last = (comServer != null
+					? System.Threading.Interlocked.Decrement(ref TestCompleteConnector.comObjectRefCount)
+					: System.Threading.Volatile.Read(ref TestCompleteConnector.comObjectRefCount)) <= 0;
 
 				int cc = 0;
 
@@ -312,7 +316,7 @@ namespace TestComplete.VSI.Tests
 
 				if (this.comManager != null)
 				{
-					if (needCallQuit && cc == 0)
+					if (needCallQuit && cc == 0 && last)
 					{
 						// Looked up before Quit. Only a single match by name is waited for; with
 						// several, no process is waited for.
@@ -339,7 +343,8 @@ namespace TestComplete.VSI.Tests
 					System.Runtime.InteropServices.Marshal.ReleaseComObject(comServer);
 					comServer = null;
 				}
-				MessageFilter.Revoke(); 
+				if (last)
+					MessageFilter.Revoke(); 
 
 				if (process != null)
 				{

@@ -83,37 +83,41 @@ namespace TestComplete.VSI.Tests
             throw new ApplicationException(errorString);
           }
 
-          string errMessage = "";
+          string errMessage = tcTest.TestCompleteProjectFile;
 
           string testThashA = tcTest.Configuration.ConfigHash;
-          // Restored in the inner finally so the tool returns to its previous run mode.
+          // Restored in the inner finally so the tool returns to its previous run mode, also when
+          // the project is missing, fails to open or has changed.
           TaqRunMode oldRunMode = connector.BaseManager.RunMode;
 
             connector.BaseManager.RunMode = TaqRunMode.rmHeadless;
 
-            if (!File.Exists(tcTest.TestCompleteProjectFile))
-              throw new ApplicationException(
-                string.Format("File not found {0}", tcTest.TestCompleteProjectFile));
-
-            if (!connector.ProjectSuiteManager.Open(tcTest.TestCompleteProjectFile))
-              throw new ApplicationException(
-                string.Format("Cannot open project {0}", tcTest.TestCompleteProjectFile));
-
-            ItcTestIntegrationManager tiManager = (ItcTestIntegrationManager)connector.IntegrationManager;
-
-            // Two separate configs: oldConfig keeps the project's own flags for the restore,
-            // tcConfig receives the stored flags.
-            ItcTestIntegrationConfig oldConfig = tiManager.GetTestConfig();
-            ItcTestIntegrationConfig tcConfig = tiManager.GetTestConfig();
-
-            // The stored tree must come from the same project config, otherwise monikers may not
-            // match; the run is refused.
-            if (tcTest.Configuration.ConfigHash != oldConfig.GetConfigHash())
-                throw new ApplicationException(
-                    string.Format("TestComplete project {0} changed.", errMessage));
-
+            ItcTestIntegrationManager tiManager = null;
+            ItcTestIntegrationConfig oldConfig = null;
+            ItcTestIntegrationConfig tcConfig = null;
             try
             {
+              if (!File.Exists(tcTest.TestCompleteProjectFile))
+                throw new ApplicationException(
+                  string.Format("File not found {0}", tcTest.TestCompleteProjectFile));
+
+              if (!connector.ProjectSuiteManager.Open(tcTest.TestCompleteProjectFile))
+                throw new ApplicationException(
+                  string.Format("Cannot open project {0}", tcTest.TestCompleteProjectFile));
+
+              tiManager = (ItcTestIntegrationManager)connector.IntegrationManager;
+
+              // Two separate configs: oldConfig keeps the project's own flags for the restore,
+              // tcConfig receives the stored flags.
+              oldConfig = tiManager.GetTestConfig();
+              tcConfig = tiManager.GetTestConfig();
+
+              // The stored tree must come from the same project config, otherwise monikers may not
+              // match; the run is refused.
+              if (tcTest.Configuration.ConfigHash != oldConfig.GetConfigHash())
+                  throw new ApplicationException(
+                      string.Format("TestComplete project {0} changed.", errMessage));
+
               tcTest.Configuration.ApplyToConfig(tcConfig);
               tiManager.SetTestConfig(tcConfig);
 
@@ -162,7 +166,8 @@ namespace TestComplete.VSI.Tests
             {
                 // Runs even when the suite throws; oldConfig is still needed here, so the COM
                 // objects are released only afterwards.
-                tiManager.SetTestConfig(oldConfig);
+                if (oldConfig != null)
+                    tiManager.SetTestConfig(oldConfig);
                 connector.BaseManager.RunMode = oldRunMode;
 
                 if (oldConfig != null)

@@ -264,11 +264,11 @@ namespace TestComplete.VSI.Tests
 
         /// <summary>
         /// Space toggles the focused node and its subtree to the opposite of the focused node's own
-        /// state, not each child's state individually.
+        /// state, not each child's state individually. With no focused node it does nothing.
         /// </summary>
         private void testTreeList_KeyDown(object sender, System.Windows.Forms.KeyEventArgs e)
         {
-            if (e.KeyData == Keys.Space)
+            if (e.KeyData == Keys.Space && testTreeView.FocusedNode != null)
             {
                 testTreeView.BeginUpdate();
                 try
@@ -331,10 +331,10 @@ namespace TestComplete.VSI.Tests
                                 // waiting for window visible
                                 if (!IsWindowVisible(uiShell.MainWindowHandle))
                                 {
-                                    // Blocks the UI thread, polling every 500 ms until the tool's
-                                    // main window becomes visible, then waits one more second
-                                    // before activating it.
-                                    while (!IsWindowVisible(uiShell.MainWindowHandle))
+                                    // Blocks the UI thread, polling every 500 ms for up to 60 s
+                                    // until the tool's main window becomes visible, then waits one
+                                    // more second before activating it.
+                                    for (int waited = 0; !IsWindowVisible(uiShell.MainWindowHandle) && waited < 60000; waited += 500)
                                         System.Threading.Thread.Sleep(500); // wait while window is visible
                                     System.Threading.Thread.Sleep(1000); // wait for initialization
                                     SetForegroundWindow(uiShell.MainWindowHandle);
@@ -344,7 +344,7 @@ namespace TestComplete.VSI.Tests
                                 ShowWindowAsync(uiShell.MainWindowHandle, 3);
                             }
                         }
-                        else
+                        else if (uiShell != null)
                             SwitchToThisWindow(uiShell.MainWindowHandle, false);
 
                         if (uiShell != null)

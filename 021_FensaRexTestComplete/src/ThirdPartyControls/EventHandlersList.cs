@@ -187,7 +187,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
           .RemoveEventHandler(attached_desc.obj, attached_desc.handler);
       }
 
-      m_delegates.Clear();
+      m_attached_delegates.Clear();
     }
 
     /// <summary>
@@ -251,6 +251,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls
         }
 
         Type generic_type = FindType(generic_typeName);
+        if (generic_type == null)
+        {
+          return null;
+        }
 
         Type[] generic_parameters = 
           new Type[generic_arguments.Length];
@@ -307,6 +311,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
     private TypeBuilder m_type_builder;
     private FieldBuilder m_record_provider_field;
     private Type m_event_listener_type;
+    private readonly System.Collections.Generic.HashSet<string> m_defined_methods = new System.Collections.Generic.HashSet<string>();
 
     private readonly string m_listener_type_name;
     public string ListenerTypeName
@@ -374,6 +379,12 @@ namespace FensaRex.TestComplete.ThirdPartyControls
         return;
       }      
 
+      // A handler registered for several events of one arguments type gets one method.
+      if (!m_defined_methods.Add(read_delegate.Method.Name + "(" + event_args_type.FullName + ")"))
+      {
+        return;
+      }
+
         // The method name must match the provider's handler name, because WrapDelegate binds to it
         // by name.
         MethodBuilder method_builder = m_type_builder.DefineMethod(
@@ -432,29 +443,39 @@ namespace FensaRex.TestComplete.ThirdPartyControls
   }
 
     /// <summary>
-    /// Resolves non-generic names only. Any exception from an assembly is swallowed, giving null or
-    /// the last value found.
+    /// Resolves non-generic names only. An assembly that throws is passed over; a name with an
+    /// assembly part is resolved by the runtime.
     /// </summary>
     public class RecordingProviderHelpers
     {
         public static Type FindType(string TypeName)
         {
             Type t = null;
-            try
+            AppDomain currentDomain = AppDomain.CurrentDomain;
+            Assembly[] assemblies = currentDomain.GetAssemblies();
+            foreach (Assembly a in assemblies)
             {
-                AppDomain currentDomain = AppDomain.CurrentDomain;
-                Assembly[] assemblies = currentDomain.GetAssemblies();
-                foreach (Assembly a in assemblies)
+                try
                 {
                     t = a.GetType(TypeName, false);
-                    if (t != null)
-                    {
-                        break;
-                    }
+                }
+                catch
+                {
+                }
+                if (t != null)
+                {
+                    break;
                 }
             }
-            catch
+            if (t == null && TypeName.IndexOf(',') != -1)
             {
+                try
+                {
+                    t = Type.GetType(TypeName, false);
+                }
+                catch
+                {
+                }
             }
 
             return t;

@@ -82,9 +82,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 
 		/// <summary>
 		/// Fills the item name and, for nodes holding a check box, option button or custom control,
-		/// the click offset inside the node.
+		/// the click offset inside the node. Returns false when no node is at the click point.
 		/// </summary>
-		private void InternalClickHandler(IRecordingEvent recordingEvent, Object sender, EventArgs e)
+		private bool InternalClickHandler(IRecordingEvent recordingEvent, Object sender, EventArgs e)
 		{
 			// read X,Y
 			Type tipe = e.GetType();
@@ -102,6 +102,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			MethodInfo method = senderType.GetMethod("GetNodeAtPoint", paramTypes);
 			object[] parameters = {x, y};
 			object node = method.Invoke(sender, parameters);
+			if (node == null)
+				return false;
 
 			Type nodeType = node.GetType();
 			prop = nodeType.GetProperty("Bounds");
@@ -140,6 +142,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			string tmp = (string)fullPath;
 			string s = tmp.Replace(tmpPathSeparator, "|");
 			recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, s);
+			return true;
 		}
 		
 		public void OnClick(Object sender, EventArgs e)
@@ -149,8 +152,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			{
 				IRecordingEvent recordingEvent;
 				recordingEvent = CreateEvent(ControlEventType.CM_TreeView_ClickItem_Event);
-				InternalClickHandler(recordingEvent, sender, e);
-				RecordEvent(recordingEvent);
+				if (InternalClickHandler(recordingEvent, sender, e))
+					RecordEvent(recordingEvent);
 			}
 		}
 
@@ -160,8 +163,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			{
 				IRecordingEvent recordingEvent;
 				recordingEvent = CreateEvent(ControlEventType.CM_TreeView_DblClickItem_Event);
-				InternalClickHandler(recordingEvent, sender, e);
-				RecordEvent(recordingEvent);
+				if (InternalClickHandler(recordingEvent, sender, e))
+					RecordEvent(recordingEvent);
 			}
 		}
 	}

@@ -74,9 +74,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 
 			m_handler = HandlerWrappers.WrapDelegate(m_handler, changeEventArgsType, changedEventType);
 
-			// The list is kept so detaching removes the handler from the same items it was added
-			// to.
-			m_items_list = (ArrayList)items;
+			// A copy of the list is kept so detaching removes the handler from the same items it
+			// was added to, also when the bar's items change meanwhile.
+			m_items_list = (ArrayList)((ArrayList)items).Clone();
 			for(int i = 0; i < m_items_list.Count; i++)
 			{
 				((object)m_items_list[i]).GetType().GetEvent("PropertyChanged").AddEventHandler(m_items_list[i], m_handler);
