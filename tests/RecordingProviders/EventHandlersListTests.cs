@@ -19,15 +19,20 @@ public class EventHandlersListTests
         public void OnClick(object sender, EventArgs e) => Count++;
     }
 
+    public static readonly TheoryData<Type> OneProviderOfEachAssembly = new TheoryData<Type>
+    {
+        typeof(FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport.CheckEditRecordingProvider),
+        typeof(FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport.CheckBoxAdvRecordingProvider),
+        typeof(FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport.WPFTookitCalendarRecordingProvider),
+        typeof(FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport.RadCheckBoxRecordingProvider),
+        typeof(FensaRex.TestComplete.ThirdPartyControls.InfragisticsControlsSupport.UltraButtonRecordingProvider),
+    };
+
     static void Raise(Control control, string method) =>
         typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(control, new object[] { EventArgs.Empty });
 
     [Theory]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport.CheckEditRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport.CheckBoxAdvRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport.WPFTookitCalendarRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport.RadCheckBoxRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.InfragisticsControlsSupport.UltraButtonRecordingProvider))]
+    [MemberData(nameof(OneProviderOfEachAssembly))]
     public void OneHandlerForTwoEventsIsHookedAgainOnTheNextControl(Type providerOfTheAssembly)
     {
         Type list = providerOfTheAssembly.Assembly.GetType("FensaRex.TestComplete.ThirdPartyControls.EventHandlersList");
@@ -50,11 +55,7 @@ public class EventHandlersListTests
     }
 
     [Theory]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport.CheckEditRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport.CheckBoxAdvRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport.WPFTookitCalendarRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport.RadCheckBoxRecordingProvider))]
-    [InlineData(typeof(FensaRex.TestComplete.ThirdPartyControls.InfragisticsControlsSupport.UltraButtonRecordingProvider))]
+    [MemberData(nameof(OneProviderOfEachAssembly))]
     public void TypeNamesResolveOrGiveNull(Type providerOfTheAssembly)
     {
         object provider = Activator.CreateInstance(providerOfTheAssembly);
