@@ -9,9 +9,10 @@ mkdir -p out
 rm -f out/*.xml
 status=0
 # One process a test assembly: the programs under test keep process-wide state (WinForms, the stand-ins).
+# -noreset: the X server stays up when a test's child program, its only client so far, disconnects.
 for tests in tests/*/bin/Debug/*.Tests.dll tests/*/bin/Debug/*.Tests.exe; do
   [ -f "$tests" ] || continue
-  xvfb-run -a mono "$RUNNER" "$tests" -noappdomain -parallel none -nologo -xml "out/$(basename "$tests").xml" || status=$?
+  xvfb-run -a -s "-screen 0 1280x1024x24 -noreset" mono "$RUNNER" "$tests" -noappdomain -parallel none -nologo -xml "out/$(basename "$tests").xml" || status=$?
 done
 python3 - <<'PY'
 import glob, xml.etree.ElementTree as ET
