@@ -5,7 +5,6 @@ namespace FensaRex.TestComplete.ControlsSupport
     /// <summary>
     /// Defines the event arguments GUIDs.
     /// </summary>
-    //$AT=ControlEventData
     internal sealed class ControlEventData
     {
         /// <summary>

@@ -10,7 +10,6 @@ namespace FensaRex.TestComplete.ControlsSupport
     /// with the CreateEvent method; the event arguments are
     /// identified by ControlEventData members.
     /// </remarks>
-    //$AT=ControlEventType
     internal sealed class ControlEventType
     {
         /// <summary>

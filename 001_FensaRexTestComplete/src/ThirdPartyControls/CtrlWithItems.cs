@@ -5,7 +5,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 	/// <summary>
 	/// Base class for wrappers of controls with items; defines the GetItemName method.
 	/// </summary>
-    //$AT=CtrlWithItems
     public abstract class CtrlWithItems
     {
         /// <summary>
@@ -42,7 +41,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 
         /// <summary>
         /// determines derived instance is derived
-        /// from a base class with the specified name, ignores nieghboring
+        /// from a base class with the specified name, ignores neighboring
         /// assemblies with the same class name
         /// </summary>
         /// <param name="obj">The instance to test.</param>

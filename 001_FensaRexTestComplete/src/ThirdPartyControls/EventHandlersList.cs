@@ -6,7 +6,6 @@ using FensaRex.TestComplete.CustomControls;
 
 namespace FensaRex.TestComplete.ThirdPartyControls
 {
-    //$AT=EventHandlersList
     public class EventHandlersList : BaseRecordingProvider
     {
         /// <summary>
@@ -41,15 +40,15 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 }
                 // The name is this class's full name plus "EventListener", so two instances of one
                 // provider class share a dynamic type and its defined methods.
-                string listene_type_name = this.GetType().FullName + "EventListener";
+                string listener_type_name = this.GetType().FullName + "EventListener";
                 foreach ( EventListenerWrapperGenerator wrapper in m_handler_wrappers )
                 {
-                    if ( wrapper.ListenerTypeName == listene_type_name )
+                    if ( wrapper.ListenerTypeName == listener_type_name )
                     {
                         return wrapper;
                     }
                 }
-                EventListenerWrapperGenerator generator = new EventListenerWrapperGenerator( listene_type_name );
+                EventListenerWrapperGenerator generator = new EventListenerWrapperGenerator( listener_type_name );
                 m_handler_wrappers.Add( generator );
                 return generator;
             }

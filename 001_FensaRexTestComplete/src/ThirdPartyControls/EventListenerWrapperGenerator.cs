@@ -9,7 +9,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls
     /// <summary>
     /// Automates creation of proxy objects for events.
     /// </summary>
-    //$AT=EventListenerWrapperGenerator
     public class EventListenerWrapperGenerator
     {
         /// <summary>

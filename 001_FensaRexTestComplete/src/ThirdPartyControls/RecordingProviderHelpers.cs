@@ -6,7 +6,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 	/// <summary>
 	/// Provides helper methods for recording providers
 	/// </summary>
-    //$AT=RecordingProviderHelpers
     public class RecordingProviderHelpers
     {
 		/// <summary>

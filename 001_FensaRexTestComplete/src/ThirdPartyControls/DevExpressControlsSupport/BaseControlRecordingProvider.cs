@@ -5,7 +5,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
     /// <summary>
     /// Base class for all recording providers for DevExpress controls.
     /// </summary>
-    //$AT=BaseControlRecordingProvider
     public class BaseControlRecordingProvider : EventHandlersList
     {
         /// <summary>

@@ -8,7 +8,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
     /// Provides serialization of scrollbar events.
     /// </summary>
     /// <seealso cref="DevExpressControlsConsts"/>
-    //$AT=BaseScrollBarRecordingProvider
     public class BaseScrollBarRecordingProvider : BaseControlRecordingProvider
     {
         /// <summary>

@@ -7,7 +7,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of a DevExpress check box.
 	/// </summary>
-    //$AT=CheckEditRecordingProvider
     public class CheckEditRecordingProvider : BaseControlRecordingProvider
     {
         /// <summary>

@@ -7,7 +7,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of a DevExpress checked list box control.
 	/// </summary>
-    //$AT=CheckedListBoxControlRecordingProvider
     public class CheckedListBoxControlRecordingProvider : BaseControlRecordingProvider
     {
         /// <summary>

@@ -6,7 +6,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of DateEdit events.
 	/// </summary>
-    //$AT=DateEditRecordingProvider
     public class DateEditRecordingProvider : PopupBaseEditRecordingProvider
     {
 		/// <summary>

@@ -3,7 +3,6 @@ using FensaRex.TestComplete.CustomControls;
 
 namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 {
-    //$AT=DevExpressControlsConsts
     public class DevExpressControlsConsts
     {
         /// <summary>

@@ -7,7 +7,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of PopupBaseEdit events.
 	/// </summary>
-    //$AT=PopupBaseEditRecordingProvider
     public class PopupBaseEditRecordingProvider : BaseControlRecordingProvider
     {
         /// <summary>

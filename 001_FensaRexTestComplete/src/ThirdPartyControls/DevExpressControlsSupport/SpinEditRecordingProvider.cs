@@ -6,7 +6,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of SpinEdit events.
 	/// </summary>
-    //$AT=SpinEditRecordingProvider
     public class SpinEditRecordingProvider : BaseControlRecordingProvider
     {
 		/// <summary>
@@ -28,9 +27,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
             IRecordingEvent eventObject = CreateEvent(DevExpressControlsConsts.TP_DevExpressSpinEdit_ValueChangedEvent);
             // The property value is read from the stored control and recorded as returned.
             System.Reflection.PropertyInfo property = GetControl().GetType().GetProperty("Value");
-            object datetimeValue = property.GetValue(GetControl(), null);
+            object value = property.GetValue(GetControl(), null);
             // Set the parameters
-            eventObject.SetData(DevExpressControlsConsts.TP_DevExpressSpinEdit_Value, datetimeValue );
+            eventObject.SetData(DevExpressControlsConsts.TP_DevExpressSpinEdit_Value, value );
             // Record it in TestComplete.
             RecordEvent( eventObject );
 		}

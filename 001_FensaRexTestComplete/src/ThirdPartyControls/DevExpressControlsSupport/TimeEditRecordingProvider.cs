@@ -6,7 +6,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of TimeEdit events.
 	/// </summary>
-    //$AT=TimeEditRecordingProvider
     public class TimeEditRecordingProvider : BaseControlRecordingProvider
     {
 		/// <summary>
@@ -29,9 +28,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
             IRecordingEvent eventObject = CreateEvent(DevExpressControlsConsts.TP_DevExpressTimeEdit_EditValueChangedEvent);
             // Reads the Time property of the stored control at event time.
             System.Reflection.PropertyInfo property = GetControl().GetType().GetProperty("Time");
-            object datetimeValue = property.GetValue(GetControl(), null);
+            object timeValue = property.GetValue(GetControl(), null);
             // Set the parameters
-            eventObject.SetData(DevExpressControlsConsts.TP_DevExpressTimeEdit_Time, datetimeValue);
+            eventObject.SetData(DevExpressControlsConsts.TP_DevExpressTimeEdit_Time, timeValue);
             // Record it in TestComplete.
             RecordEvent(eventObject);
 		}

@@ -7,7 +7,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
 	/// Provides serialization of DevExpressTrackBarEvents events.
 	/// </summary>
-    //$AT=TrackBarControlRecordingProvider
     public class TrackBarControlRecordingProvider : BaseControlRecordingProvider
     {
 		/// <summary>
@@ -31,8 +30,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
             System.Reflection.PropertyInfo property = GetControl().GetType().GetProperty("Value");
             // Recorded under the shared track bar position data identifier, not a
             // DevExpress-specific one.
-            object datetimeValue = property.GetValue(GetControl(), null);
-            eventObject.SetData(ControlEventData.CM_TrackBar_Position, datetimeValue);
+            object value = property.GetValue(GetControl(), null);
+            eventObject.SetData(ControlEventData.CM_TrackBar_Position, value);
             // Record it in TestComplete.
             RecordEvent( eventObject );	
 		}

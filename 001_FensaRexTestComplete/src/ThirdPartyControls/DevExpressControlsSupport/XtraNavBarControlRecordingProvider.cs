@@ -3,7 +3,6 @@ using FensaRex.TestComplete.CustomControls;
 
 namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 {
-    //$AT=XtraNavBarControlRecordingProvider
     public class XtraNavBarControlRecordingProvider : BaseControlRecordingProvider
     {
 		public XtraNavBarControlRecordingProvider() : base() 
@@ -77,14 +76,14 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
         /// Returns the group's position in the control's Groups list, or -1 if any step is missing;
         /// IndexOf also gives -1 for an unlisted group.
         /// </summary>
-        private int NavBarGroupEventArgs_GetGroupIndex( object self )
+        private int NavBarGroupEventArgs_GetGroupIndex( object e )
         {
-            System.Reflection.PropertyInfo groupProperty = self.GetType().GetProperty( "Group" );
+            System.Reflection.PropertyInfo groupProperty = e.GetType().GetProperty( "Group" );
             if ( groupProperty == null )
             {
                 return -1;
             }
-            object groupObj = groupProperty.GetValue( self, null );
+            object groupObj = groupProperty.GetValue( e, null );
             if ( groupObj == null )
             {
                 return -1;

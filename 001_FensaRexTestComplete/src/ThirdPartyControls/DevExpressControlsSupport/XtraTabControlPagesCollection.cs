@@ -6,7 +6,6 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
 	/// <summary>
     /// Wraps the page collection of a DevExpress tab control.
 	/// </summary>
-	//$AT=XtraTabControlPagesCollection
     public class XtraTabControlPagesCollection : CtrlWithItems
     {
         /// <summary>
@@ -57,7 +56,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
         /// </summary>
         /// <param name="page">The page.</param>
         /// <returns>The page caption if it is unique, otherwise the page index.</returns>
-        public object GetPageIndex(object page)
+        public object GetPageName(object page)
         {
             // An unknown page gives index -1, and GetItemName then indexes the list with -1.
             return GetItemName(tabPagesCollection.IndexOf(page));

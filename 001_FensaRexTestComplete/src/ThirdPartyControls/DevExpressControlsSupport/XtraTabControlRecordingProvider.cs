@@ -24,36 +24,12 @@ namespace FensaRex.TestComplete.ThirdPartyControls.DevExpressControlsSupport
             if(page == null)
                 return;
             XtraTabControlPagesCollection collection = XtraTabControlPagesCollection.CreateInstance(GetControl());
-            // The page's index from the control's collection is what gets recorded, not the page
-            // object itself, even though the data key is the tab-name slot.
-            object index = collection.GetPageIndex(page);
+            // The page's name (its caption, or its index where the caption is empty or not
+            // unique) is what gets recorded, not the page object itself.
+            object pageName = collection.GetPageName(page);
             var recEvent = CreateEvent(DevExpressControlsConsts.TP_DevExpressXtraTabControl_SelectedPageChanged);
-            recEvent.SetData(FensaRex.TestComplete.ControlsSupport.ControlEventData.CM_TabControl_TabName, index);
+            recEvent.SetData(FensaRex.TestComplete.ControlsSupport.ControlEventData.CM_TabControl_TabName, pageName);
             RecordEvent(recEvent);
         }
     }
-
-    public class XtraTreeListRecordingProvider : BaseControlRecordingProvider
-    {
-        public XtraTreeListRecordingProvider()
-        {
-            RegisterEvent("BeforeExpand", new EventHandler(OnBeforeExpand), "DevExpress.XtraTreeList.BeforeExpandEventArgs", "DevExpress.XtraTreeList.BeforeExpandEventHandler");
-            RegisterEvent("BeforeCollapse", new EventHandler(OnBeforeCollapse), "DevExpress.XtraTreeList.BeforeCollapseEventArgs", "DevExpress.XtraTreeList.BeforeCollapseEventHandler");
-        }
-
-        public void OnBeforeExpand(object sender, EventArgs e)
-        {
-            // A null sender records nothing. The recorded event carries no node data.
-            if(sender != null)
-                RecordEvent(CreateEvent(DevExpressControlsConsts.TP_DevExpressTreeListBeforeExpandNode));
-        }
-
-        public void OnBeforeCollapse(object sender, EventArgs e)
-        {
-            if(sender != null)
-                RecordEvent(CreateEvent(DevExpressControlsConsts.TP_DevExpressTreeListBeforeCollapseNode));
-        }
-
-    }
-
 }
