@@ -321,10 +321,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls {
         public static Type FindType(string TypeName) {
             Type type = null;
             AppDomain domain = AppDomain.CurrentDomain;
-            Assembly[] assembles = domain.GetAssemblies();
-            foreach(Assembly assemble in assembles) {
+            Assembly[] assemblies = domain.GetAssemblies();
+            foreach(Assembly assembly in assemblies) {
                 try {
-                    type = assemble.GetType(TypeName, false);
+                    type = assembly.GetType(TypeName, false);
                 } catch {
                 }
                 if(type != null) {

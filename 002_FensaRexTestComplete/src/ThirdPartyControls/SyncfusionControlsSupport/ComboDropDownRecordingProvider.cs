@@ -29,12 +29,12 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport {
             if(sender != null) {
                 Type sender_type = sender.GetType();
                 PropertyInfo droppedDownPi = sender_type.GetProperty("DroppedDown");
-                bool droppedDownResObj = (bool)droppedDownPi.GetValue(sender, null);
+                bool droppedDown = (bool)droppedDownPi.GetValue(sender, null);
                 // Only a click that leaves the list closed is recorded, always with Dropped set to
                 // false.
-                if(droppedDownResObj == false) {
+                if(droppedDown == false) {
                     IRecordingEvent rec_event = this.CreateEvent(SyncfusionControlsConsts.TP_SyncfusionComboDropDown_CloseUp);
-                    rec_event.SetData(ControlEventData.CM_DropDown_Dropped, droppedDownResObj);
+                    rec_event.SetData(ControlEventData.CM_DropDown_Dropped, droppedDown);
                     this.RecordEvent(rec_event);
                 }
             }

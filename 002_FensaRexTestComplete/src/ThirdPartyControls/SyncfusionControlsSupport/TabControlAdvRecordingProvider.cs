@@ -29,10 +29,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport {
                 Type control_type = this.m_control.GetType();
                 PropertyInfo tabPagesPi = control_type.GetProperty("TabPages");
                 object tabPagesPiResObj = tabPagesPi.GetValue(this.m_control, null);
-                Type tabPagesAdv = tabPagesPiResObj.GetType();
+                Type tabPagesType = tabPagesPiResObj.GetType();
                 // IndexOf is looked up by its TabPageAdv parameter. If that type is not loaded,
                 // the lookup and call fail.
-                object indexOfRes = tabPagesAdv.GetMethod("IndexOf", new Type[] {RecordingProviderHelpers.FindType("Syncfusion.Windows.Forms.Tools.TabPageAdv")}).Invoke(tabPagesPiResObj, new object[] {sender});
+                object indexOfRes = tabPagesType.GetMethod("IndexOf", new Type[] {RecordingProviderHelpers.FindType("Syncfusion.Windows.Forms.Tools.TabPageAdv")}).Invoke(tabPagesPiResObj, new object[] {sender});
                 IRecordingEvent rec_event = CreateEvent(ControlEventType.CM_ClosableTabControl_CloseTab_Event);
                 rec_event.SetData(ControlEventData.CM_TabControl_TabName, indexOfRes);
                 this.RecordEvent(rec_event);

@@ -87,11 +87,11 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 		private bool InternalClickHandler(IRecordingEvent recordingEvent, Object sender, EventArgs e)
 		{
 			// read X,Y
-			Type tipe = e.GetType();
+			Type argsType = e.GetType();
 			PropertyInfo prop;
-			prop = tipe.GetProperty("X");
+			prop = argsType.GetProperty("X");
 			object x = prop.GetValue(e, null);
-			prop = tipe.GetProperty("Y");
+			prop = argsType.GetProperty("Y");
 			object y = prop.GetValue(e, null);
 
 			Type senderType = sender.GetType();
@@ -114,13 +114,13 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			prop = boundsType.GetProperty("Top");
 			object t = prop.GetValue(bounds, null);
 			
-			PropertyInfo pi1 = nodeType.GetProperty("ShowCheckBox");
-			PropertyInfo pi2 = nodeType.GetProperty("ShowOptionButton");
-			PropertyInfo pi3 = nodeType.GetProperty("CustomControl");
+			PropertyInfo showCheckBoxProp = nodeType.GetProperty("ShowCheckBox");
+			PropertyInfo showOptionButtonProp = nodeType.GetProperty("ShowOptionButton");
+			PropertyInfo customControlProp = nodeType.GetProperty("CustomControl");
 
-			object check = pi1.GetValue(node, null);
-			object option = pi2.GetValue(node, null);
-			object customControl = pi3.GetValue(node, null);
+			object check = showCheckBoxProp.GetValue(node, null);
+			object option = showOptionButtonProp.GetValue(node, null);
+			object customControl = customControlProp.GetValue(node, null);
 
 			// The offset is only stored when the node has an inner element, where the click
 			// position inside the node matters.
@@ -134,8 +134,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemY, dy);
 			}
 
-			PropertyInfo prop05 = senderType.GetProperty("PathSeparator");
-			object pathSeparator = prop05.GetValue(sender, null);
+			PropertyInfo pathSeparatorProp = senderType.GetProperty("PathSeparator");
+			object pathSeparator = pathSeparatorProp.GetValue(sender, null);
 			string tmpPathSeparator = (string)pathSeparator;
 			prop = nodeType.GetProperty("FullPath");
 			object fullPath = prop.GetValue(node, null);

@@ -57,13 +57,13 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 
 		public override void AttachToControlEvents(object control)
 		{
-			Type tipe = control.GetType();
-			PropertyInfo prop = tipe.GetProperty("Bar");
-			object ownerBar = prop.GetValue(control, null);
+			Type controlType = control.GetType();
+			PropertyInfo barProp = controlType.GetProperty("Bar");
+			object ownerBar = barProp.GetValue(control, null);
 
-			Type tipe15 = ownerBar.GetType();
-			PropertyInfo prop05 = tipe15.GetProperty("Items");
-			object items = prop05.GetValue(ownerBar, null);
+			Type barType = ownerBar.GetType();
+			PropertyInfo itemsProp = barType.GetProperty("Items");
+			object items = itemsProp.GetValue(ownerBar, null);
 
 			Type changeEventArgsType = FindType("Syncfusion.ComponentModel.SyncfusionPropertyChangedEventArgs");
 			Type changedEventType = FindType("Syncfusion.ComponentModel.SyncfusionPropertyChangedEventHandler");
@@ -79,7 +79,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			m_items_list = (ArrayList)((ArrayList)items).Clone();
 			for(int i = 0; i < m_items_list.Count; i++)
 			{
-				((object)m_items_list[i]).GetType().GetEvent("PropertyChanged").AddEventHandler(m_items_list[i], m_handler);
+				m_items_list[i].GetType().GetEvent("PropertyChanged").AddEventHandler(m_items_list[i], m_handler);
 			}
 		}
 
@@ -87,7 +87,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 		{	
 			for(int i = 0; i < m_items_list.Count; i++)
 			{
-				((object)m_items_list[i]).GetType().GetEvent("PropertyChanged").RemoveEventHandler(m_items_list[i], m_handler);
+				m_items_list[i].GetType().GetEvent("PropertyChanged").RemoveEventHandler(m_items_list[i], m_handler);
 			}
 		}
 	}
