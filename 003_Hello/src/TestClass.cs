@@ -165,8 +165,8 @@ namespace Hello
 		{
 		  var activeWindow;
 		  var varWindow;
-		  var wImagePropertie;
-		  var wRibbonFoo;
+		  var wImageProperties;
+		  var wRibbon;
 		  var wMSToolbar;
 		  var wMSToolBox;
 		  var wPictureToDraw;
@@ -176,9 +176,9 @@ namespace Hello
 		  activeWindow = mspaint["WaitWindow"].Invoke("MSPaintApp", "*", 1, 5000 );
 		  activeWindow["Maximize"].Invoke(); 
 		  
-		  wRibbonFoo = activeWindow["Window"].Invoke("UIRibbonCommandBarDock", "UIRibbonDockTop")["Window"].Invoke("UIRibbonCommandBar", "Ribbon")["Window"].Invoke("UIRibbonWorkPane", "Ribbon")["Window"].Invoke("NUIPane")["PropertyPage"].Invoke("Ribbon");
+		  wRibbon = activeWindow["Window"].Invoke("UIRibbonCommandBarDock", "UIRibbonDockTop")["Window"].Invoke("UIRibbonCommandBar", "Ribbon")["Window"].Invoke("UIRibbonWorkPane", "Ribbon")["Window"].Invoke("NUIPane")["PropertyPage"].Invoke("Ribbon");
 		  
-		  wRibbonFoo["Button"].Invoke(1)["GridDropDownButton"].Invoke("Application menu")["Click"].Invoke();
+		  wRibbon["Button"].Invoke(1)["GridDropDownButton"].Invoke("Application menu")["Click"].Invoke();
 		  
 		  mspaint["Window"].Invoke("Net UI Tool Window Layered")["Window"].Invoke("NetUIHWND")["Pane"].Invoke(0)["Client"].Invoke(0)["Grouping"].Invoke(0)["MenuItem"].Invoke("New")["Click"].Invoke();
 		  
@@ -191,23 +191,23 @@ namespace Hello
 		    varWindow["Keys"].Invoke("n");
 		  }
 		  
-		  wRibbonFoo["Button"].Invoke(1)["GridDropDownButton"].Invoke("Application menu")["Click"].Invoke();
+		  wRibbon["Button"].Invoke(1)["GridDropDownButton"].Invoke("Application menu")["Click"].Invoke();
 		  
 		  mspaint["Window"].Invoke("Net UI Tool Window Layered")["Window"].Invoke("NetUIHWND")["Pane"].Invoke(0)["Client"].Invoke(0)["Grouping"].Invoke(3)["MenuItem"].Invoke("Properties")["Click"].Invoke();
 		  
-		  wImagePropertie = mspaint["Window"].Invoke("#32770", "Image Properties");
+		  wImageProperties = mspaint["Window"].Invoke("#32770", "Image Properties");
 		  
-		  wImagePropertie["Window"].Invoke("Button", "&Pixels" )["ClickButton"].Invoke();
-		  wImagePropertie["Window"].Invoke("Button", "Co&lor" )["ClickButton"].Invoke();
+		  wImageProperties["Window"].Invoke("Button", "&Pixels" )["ClickButton"].Invoke();
+		  wImageProperties["Window"].Invoke("Button", "Co&lor" )["ClickButton"].Invoke();
 		  
-		  wImagePropertie["Window"].Invoke("Edit","" ,1)["wText"] = 800;
-		  wImagePropertie["Window"].Invoke("Edit","" ,2)["wText"] = 600;
+		  wImageProperties["Window"].Invoke("Edit","" ,1)["wText"] = 800;
+		  wImageProperties["Window"].Invoke("Edit","" ,2)["wText"] = 600;
 		  
-		  wImagePropertie["Window"].Invoke("Button", "OK")["ClickButton"].Invoke();
+		  wImageProperties["Window"].Invoke("Button", "OK")["ClickButton"].Invoke();
 		  
-		  wMSToolbar = wRibbonFoo["Pane"].Invoke("Lower Ribbon")["Client"].Invoke(0)["PropertyPage"].Invoke("Home")["ToolBar"].Invoke("Colors")["Grouping"].Invoke(0);
+		  wMSToolbar = wRibbon["Pane"].Invoke("Lower Ribbon")["Client"].Invoke(0)["PropertyPage"].Invoke("Home")["ToolBar"].Invoke("Colors")["Grouping"].Invoke(0);
 		  
-		  wMSToolBox = wRibbonFoo["Pane"].Invoke("Lower Ribbon")["Client"].Invoke(0)["PropertyPage"].Invoke("Home")["ToolBar"].Invoke("Tools");
+		  wMSToolBox = wRibbon["Pane"].Invoke("Lower Ribbon")["Client"].Invoke(0)["PropertyPage"].Invoke("Home")["ToolBar"].Invoke("Tools");
 		  
 		  wPictureToDraw = activeWindow["Window"].Invoke("MSPaintView")["Window"].Invoke("Afx:*:8"); 
 		  
@@ -224,34 +224,34 @@ namespace Hello
 		   
 		  // A blank string at the shadow position applies the font and size before any letter is
 		  // drawn.
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 152, 152, " ", varFont);   
+		  DrawString_w7(wPictureToDraw, wRibbon, 152, 152, " ", varFont);   
 		    
 		  // The grey letters sit 2 px right of and below the coloured ones and are drawn first.
 		  // For example, grey "T" at (152, 152) and then red "T" at (150, 150) leaves a 2 px
 		  // shadow. Letters are 100 px apart.
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 152, 152, "T", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 152, 152, "T", varFont);
 		  
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 252, 152, "E", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 252, 152, "E", varFont);
 		      
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 352, 152, "S", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 352, 152, "S", varFont);
 		  
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 452, 152, "T", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 452, 152, "T", varFont);
 		  
 		  SetColor(mspaint, 255, 0, 0);
 		          
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 150, 150, "T", varFont);   
+		  DrawString_w7(wPictureToDraw, wRibbon, 150, 150, "T", varFont);   
 		    
 		  SetColor(mspaint, 0, 255, 0); 
 		     
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 250, 150, "E", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 250, 150, "E", varFont);
 		      
 		  SetColor(mspaint, 0, 0, 255);
 		  
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 350, 150, "S", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 350, 150, "S", varFont);
 		  
 		  SetColor(mspaint, 255, 0, 255);
 		  
-		  DrawString_w7(wPictureToDraw, wRibbonFoo, 450, 150, "T", varFont);
+		  DrawString_w7(wPictureToDraw, wRibbon, 450, 150, "T", varFont);
 		}
 		
 		/// <summary>
