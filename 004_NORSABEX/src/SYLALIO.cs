@@ -582,8 +582,8 @@ namespace NORSABEX
                 return false;
             if (s.Value == null)
                 return false;
-            DateTime sda = (DateTime)s.Value;
-            if ((sda < From) || (sda > To))
+            DateTime stateChangeDate = (DateTime)s.Value;
+            if ((stateChangeDate < From) || (stateChangeDate > To))
                 return false;
 
             s = CurrentFields["State"];
