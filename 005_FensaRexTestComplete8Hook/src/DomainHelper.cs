@@ -171,9 +171,9 @@ namespace FensaRex.TestComplete8.Hook
         private void OnAssemblyLoad(object sender, AssemblyLoadEventArgs args)
         {
             String assembly = null;
-            Assembly tmp = args.LoadedAssembly;
-            if (tmp != null)
-                assembly = tmp.FullName;
+            Assembly loadedAssembly = args.LoadedAssembly;
+            if (loadedAssembly != null)
+                assembly = loadedAssembly.FullName;
             // The host always gets a string, never null.
             callback.OnAssemblyLoad(assembly != null ? assembly : "");
         }

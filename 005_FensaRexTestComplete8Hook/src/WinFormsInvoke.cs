@@ -248,14 +248,14 @@ namespace FensaRex.TestComplete8.Hook
 			Type Result = null;
 			try
 			{
-				AppDomain Dm = AppDomain.CurrentDomain;
-				Assembly[] eqs = Dm.GetAssemblies();
+				AppDomain domain = AppDomain.CurrentDomain;
+				Assembly[] assemblies = domain.GetAssemblies();
 						
-				for (int i = 0; i < eqs.Length; i++)
+				for (int i = 0; i < assemblies.Length; i++)
 				{
 					// Returns the first match in load order. When several assemblies define the
 					// same name, which one is found depends on that order.
-					Result = eqs[i].GetType(TypeName, false);
+					Result = assemblies[i].GetType(TypeName, false);
 					if (Result != null)
 					{
 						break;
