@@ -151,7 +151,7 @@ namespace FensaRex.TestComplete8.Hook
             // CheckAccess avoids posting to our own dispatcher and then waiting on it, which would
             // deadlock.
             if (d.CheckAccess())
-                return _services.GetChildren((DependencyObject)dependencyObject, false);
+                return _services.GetChildren(d, false);
             else
                 return (object[]) WPFInvoker.SyncInvoke(d.Dispatcher, WPFServices_Internal._dispatcherPriority,
                                                         _getChildren_Delegate, new object[] {d, false});
@@ -247,7 +247,7 @@ namespace FensaRex.TestComplete8.Hook
             var v = (Visual)visual;
 
             if (v.CheckAccess())
-                return _services.IsVisualRoot((Visual)visual);
+                return _services.IsVisualRoot(v);
             else
                 return (bool)WPFInvoker.SyncInvoke(v.Dispatcher, WPFServices_Internal._dispatcherPriority,
                                                            _isVisualRoot_Delegate, new object[] { v });

@@ -27,7 +27,7 @@ namespace FensaRex.TestComplete8.Hook
     // Context
 
     private Dictionary<Type, bool> _negativeRulesTypesMap = new Dictionary<Type, bool>( 512 );
-    private Dictionary<Type, bool> _posititveRulesTypesMap = new Dictionary<Type, bool>( 512 );
+    private Dictionary<Type, bool> _positiveRulesTypesMap = new Dictionary<Type, bool>( 512 );
     private Dictionary<Type, bool> _allowedTypesMap = new Dictionary<Type, bool>( 512 );
 
     private FieldInfo _panelDangerousField = 
@@ -1193,26 +1193,26 @@ namespace FensaRex.TestComplete8.Hook
         return NMSchema.Name;
       }
 
-      DependencyObject[] charactersCalculated = ChooseByType( obj, parentChildren );
+      DependencyObject[] sameTypeSiblings = ChooseByType( obj, parentChildren );
 
       if( obj is TextBlock ||
           obj is System.Windows.Documents.TextElement )
       {
-        if( IsObjectTextUnique( obj, charactersCalculated ) )
+        if( IsObjectTextUnique( obj, sameTypeSiblings ) )
           return NMSchema.Type_Text;
         else
           return NMSchema.Type_Text_Index;
       }
       if( obj is AccessText )
       {
-        if( IsPropertyValueUnique( obj, "Text", charactersCalculated ) )
+        if( IsPropertyValueUnique( obj, "Text", sameTypeSiblings ) )
           return NMSchema.Type_NativeText;
         else
           return NMSchema.Type_NativeText_Index;
       }
       if( obj is System.Windows.Documents.Glyphs )
       {
-        if( IsPropertyValueUnique( obj, "UnicodeString", charactersCalculated ) )
+        if( IsPropertyValueUnique( obj, "UnicodeString", sameTypeSiblings ) )
           return NMSchema.Type_UnicodeString;
         else
           return NMSchema.Type_UnicodeString_Index;
@@ -1222,7 +1222,7 @@ namespace FensaRex.TestComplete8.Hook
         // Radio buttons are compared only against siblings of the same type in the same group. A
         // null list, meaning no others in the group, counts as unique.
         List<DependencyObject> objectsInGroup = 
-          ChooseByPropertyValue( obj, "GroupName", charactersCalculated );
+          ChooseByPropertyValue( obj, "GroupName", sameTypeSiblings );
         if( IsObjectTextUnique( obj, objectsInGroup ) )
           return NMSchema.Type_GroupName_Text;
         else
@@ -1232,7 +1232,7 @@ namespace FensaRex.TestComplete8.Hook
           obj is HeaderedItemsControl ||
           obj is ContentControl )
       {
-        if( IsObjectTextUnique( obj, charactersCalculated ) )
+        if( IsObjectTextUnique( obj, sameTypeSiblings ) )
           return NMSchema.Type_Text;
         else
           return NMSchema.Type_Text_Index;
@@ -1241,7 +1241,7 @@ namespace FensaRex.TestComplete8.Hook
       {
         string displayValue = (string)GetPropertyValue( obj, "DisplayMemberPath" );
         if( !string.IsNullOrEmpty( displayValue ) && 
-          IsPropertyValueUnique( obj, "DisplayMemberPath", charactersCalculated ) )
+          IsPropertyValueUnique( obj, "DisplayMemberPath", sameTypeSiblings ) )
         {
           return NMSchema.Type_DisplayMemberPath;
         }
@@ -1857,7 +1857,7 @@ namespace FensaRex.TestComplete8.Hook
       Type templatedParentType = templatedParent.GetType();
 
       bool appropriateType;
-      bool isCached = _posititveRulesTypesMap.TryGetValue( type, out appropriateType );
+      bool isCached = _positiveRulesTypesMap.TryGetValue( type, out appropriateType );
       if( isCached )
       {
         if( !appropriateType )
@@ -1941,7 +1941,7 @@ namespace FensaRex.TestComplete8.Hook
       }
       if( !isCached )
       {
-        _posititveRulesTypesMap[type] = appropriateType;
+        _positiveRulesTypesMap[type] = appropriateType;
       }
     }
 
@@ -2681,28 +2681,28 @@ namespace FensaRex.TestComplete8.Hook
     private delegate IInputElement IContentHost_InputHitTest_Delegate( Point point );
     protected IInputElement IContentHost_InputHitTest( IContentHost contentHost, Point point )
     {
-      DependencyObject cHDDD = (DependencyObject)contentHost;
-      if( cHDDD.CheckAccess() )
+      DependencyObject contentHostObject = (DependencyObject)contentHost;
+      if( contentHostObject.CheckAccess() )
         return contentHost.InputHitTest( point );
       else
       {
         Delegate del = Delegate.CreateDelegate( typeof( IContentHost_InputHitTest_Delegate ), contentHost, typeof( IContentHost ).GetMethod("InputHitTest") );
         // slow work (but better than previous) (color - dark pink)
-        return (IInputElement)WPFInvoker.SyncInvoke( cHDDD.Dispatcher, _dispatcherPriority, del, new object[] { point } );
+        return (IInputElement)WPFInvoker.SyncInvoke( contentHostObject.Dispatcher, _dispatcherPriority, del, new object[] { point } );
       }
     }
     
-    private delegate System.Collections.ObjectModel.ReadOnlyCollection<Rect> IContenHost_GetRectangles_Delegate( ContentElement child );
+    private delegate System.Collections.ObjectModel.ReadOnlyCollection<Rect> IContentHost_GetRectangles_Delegate( ContentElement child );
     protected IList<Rect> IContentHost_GetRectangles( IContentHost contentHost, ContentElement child )
     {
-      DependencyObject cHDDD = (DependencyObject)contentHost;
-      if( cHDDD.CheckAccess() )
+      DependencyObject contentHostObject = (DependencyObject)contentHost;
+      if( contentHostObject.CheckAccess() )
         return contentHost.GetRectangles( child );
       else
       {
-        Delegate del = Delegate.CreateDelegate( typeof( IContenHost_GetRectangles_Delegate ), contentHost, typeof( IContentHost ).GetMethod("GetRectangles") );
+        Delegate del = Delegate.CreateDelegate( typeof( IContentHost_GetRectangles_Delegate ), contentHost, typeof( IContentHost ).GetMethod("GetRectangles") );
         // slow work (but better than previous) (color - dark pink)
-        return (IList<Rect>)WPFInvoker.SyncInvoke( cHDDD.Dispatcher, _dispatcherPriority, del, new object[] { child } );
+        return (IList<Rect>)WPFInvoker.SyncInvoke( contentHostObject.Dispatcher, _dispatcherPriority, del, new object[] { child } );
       }
     }
 
