@@ -122,37 +122,37 @@ namespace TC8
         public static string TCPath(bool GUIInteractive)
         {
             string Result = "";
-            RegistryKey regFormKey;
+            RegistryKey setupKey;
             // A 4-byte pointer means a 32-bit process reads the plain key; a 64-bit process reads
             // the Wow6432Node branch instead.
             if (Marshal.SizeOf(typeof(IntPtr)) == 4)
             {
                 if (GUIInteractive)
                 {
-                    regFormKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\FensaRex\Test Complete\8.0\Setup");
+                    setupKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\FensaRex\Test Complete\8.0\Setup");
                 }
                 else
                 {
-                    regFormKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\FensaRex\Test Execute\8.0\Setup");
+                    setupKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\FensaRex\Test Execute\8.0\Setup");
                 }
             }
             else
             {
                 if (GUIInteractive)
                 {
-                    regFormKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Wow6432Node\FensaRex\Test Complete\8.0\Setup");
+                    setupKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Wow6432Node\FensaRex\Test Complete\8.0\Setup");
                 }
                 else
                 {
-                    regFormKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Wow6432Node\FensaRex\Test Execute\8.0\Setup");
+                    setupKey = Registry.LocalMachine.OpenSubKey(@"SOFTWARE\Wow6432Node\FensaRex\Test Execute\8.0\Setup");
                 }
             }
 
-            if (regFormKey != null)
+            if (setupKey != null)
             {
                 // A present key without a "Product Path" value makes GetValue return null, and
                 // ToString then throws.
-                Result = regFormKey.GetValue("Product Path").ToString();
+                Result = setupKey.GetValue("Product Path").ToString();
 
                 // A separator is added only when missing, so paths stored with or without a
                 // trailing backslash both resolve.
@@ -169,7 +169,7 @@ namespace TC8
                 {
                      Result += @"bin\TestExecute.exe";
                 }
-                regFormKey.Close();
+                setupKey.Close();
             }
 
             return Result;
