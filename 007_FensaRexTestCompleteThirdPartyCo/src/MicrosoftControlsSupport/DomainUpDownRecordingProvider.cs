@@ -27,10 +27,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport
         FensaRex.TestComplete.CustomControls.IRecordingEvent recordingEvent =
           CreateEvent(FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport.
             MicrosoftControlsConsts.TP_MicrosoftUpDownValueChangedEvent);
-        // The Text property is read through Control, so the value recorded is the displayed
-        // string, not the selected item object.
+        // The Text property is recorded, so the value is the displayed string, not the selected
+        // item object.
         recordingEvent.SetData(FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport.
-          MicrosoftControlsConsts.TP_MicrosoftUpDownValue, ((Control)domainUpDown).Text);
+          MicrosoftControlsConsts.TP_MicrosoftUpDownValue, domainUpDown.Text);
 
         RecordEvent(recordingEvent);
       }

@@ -20,21 +20,21 @@ namespace FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport
       // sender is checked, but e and AddedItems are assumed non-null.
       if (sender != null)      
       {
-        Type typeProperty = e.GetType();
-        PropertyInfo property = typeProperty.GetProperty("AddedItems");
+        Type argsType = e.GetType();
+        PropertyInfo property = argsType.GetProperty("AddedItems");
         // AddedItems is read reflectively; the cast below requires it to be an object array.
-        Object pvalue = property.GetValue(e, null);
+        Object addedItems = property.GetValue(e, null);
 
-        Type arType = pvalue.GetType();
-        PropertyInfo lengthProperty = arType.GetProperty("Length");
-        Object lvalue = lengthProperty.GetValue(pvalue, null);
+        Type addedItemsType = addedItems.GetType();
+        PropertyInfo lengthProperty = addedItemsType.GetProperty("Length");
+        Object lengthValue = lengthProperty.GetValue(addedItems, null);
 
-        int length = (int)lvalue;
+        int length = (int)lengthValue;
         // A deselection adds nothing, so there is no new date to record.
         if (length == 0)
           return;
 
-        Object[] array = (Object[])pvalue;
+        Object[] array = (Object[])addedItems;
 
         // Only the last added date is recorded, e.g. with three dates added, index 2.
         DateTime newDateTime = (DateTime)array[length - 1];

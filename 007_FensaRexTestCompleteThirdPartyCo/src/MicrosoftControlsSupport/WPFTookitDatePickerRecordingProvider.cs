@@ -20,21 +20,21 @@ namespace FensaRex.TestComplete.ThirdPartyControls.MicrosoftControlsSupport
       // e and its AddedItems are assumed present once sender is non-null.
       if (sender != null)      
       {
-        Type typeProperty = e.GetType();
-        PropertyInfo property = typeProperty.GetProperty("AddedItems");
-        Object pvalue = property.GetValue(e, null);
+        Type argsType = e.GetType();
+        PropertyInfo property = argsType.GetProperty("AddedItems");
+        Object addedItems = property.GetValue(e, null);
 
-        Type arType = pvalue.GetType();
-        PropertyInfo lengthProperty = arType.GetProperty("Length");
-        Object lvalue = lengthProperty.GetValue(pvalue, null);
+        Type addedItemsType = addedItems.GetType();
+        PropertyInfo lengthProperty = addedItemsType.GetProperty("Length");
+        Object lengthValue = lengthProperty.GetValue(addedItems, null);
 
-        int length = (int)lvalue;
+        int length = (int)lengthValue;
         // A cleared date adds nothing, so there is no new date to record.
         if (length == 0)
           return;
 
         // The cast requires AddedItems to be an object array.
-        Object[] array = (Object[])pvalue;
+        Object[] array = (Object[])addedItems;
 
         // The last added item is taken as the new date.
         DateTime newDateTime = (DateTime)array[length - 1];
