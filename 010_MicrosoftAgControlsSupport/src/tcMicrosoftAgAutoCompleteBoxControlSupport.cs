@@ -10,23 +10,23 @@ namespace MicrosoftAgControlsSupport
 	/// </summary>
 	public class tcMicrosoftAgAutoCompleteBoxControlSupport : FensaRex.TestComplete.AgAgent.UI.CustomControls.BaseRecordingProvider
 	{
-		private AutoCompleteBox m_text_box;
+		private AutoCompleteBox m_auto_complete_box;
 
 		protected override void AttachToControlEvents(System.Object control)
 		{
             // A control of another type leaves the field null and the next line throws.
-            m_text_box = control as AutoCompleteBox;
-			m_text_box.TextChanged += new System.Windows.RoutedEventHandler(OnTextBoxTextChangedChanged);
+            m_auto_complete_box = control as AutoCompleteBox;
+			m_auto_complete_box.TextChanged += new System.Windows.RoutedEventHandler(OnAutoCompleteBoxTextChanged);
 		}
 
 
 
 		protected override void DetachFromControlEvents()
 		{
-            m_text_box.TextChanged -= new System.Windows.RoutedEventHandler(OnTextBoxTextChangedChanged);
+            m_auto_complete_box.TextChanged -= new System.Windows.RoutedEventHandler(OnAutoCompleteBoxTextChanged);
         }
 
-		private void OnTextBoxTextChangedChanged(System.Object sender, System.Windows.RoutedEventArgs e)
+		private void OnAutoCompleteBoxTextChanged(System.Object sender, System.Windows.RoutedEventArgs e)
 		{
             System.Windows.Controls.AutoCompleteBox tb = sender as System.Windows.Controls.AutoCompleteBox;
 			// One event per TextChanged, so typing "abc" records "a", "ab" and "abc".

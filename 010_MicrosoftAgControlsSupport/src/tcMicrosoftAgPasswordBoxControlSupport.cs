@@ -11,23 +11,23 @@ namespace MicrosoftAgControlsSupport
 	public class tcMicrosoftAgPasswordBoxControlSupport 
         : FensaRex.TestComplete.AgAgent.UI.CustomControls.BaseRecordingProvider
 	{
-        private PasswordBox m_text_box;
+        private PasswordBox m_password_box;
 
         protected override void AttachToControlEvents(System.Object control)
         {
             // A control of another type leaves the field null and the next line throws.
-            m_text_box = control as PasswordBox;
-            m_text_box.PasswordChanged += new System.Windows.RoutedEventHandler(OnTextBoxTextChangedChanged);
+            m_password_box = control as PasswordBox;
+            m_password_box.PasswordChanged += new System.Windows.RoutedEventHandler(OnPasswordBoxPasswordChanged);
         }
 
 
 
         protected override void DetachFromControlEvents()
         {
-            m_text_box.PasswordChanged -= new System.Windows.RoutedEventHandler(OnTextBoxTextChangedChanged);
+            m_password_box.PasswordChanged -= new System.Windows.RoutedEventHandler(OnPasswordBoxPasswordChanged);
         }
 
-        private void OnTextBoxTextChangedChanged(System.Object sender, System.Windows.RoutedEventArgs e)
+        private void OnPasswordBoxPasswordChanged(System.Object sender, System.Windows.RoutedEventArgs e)
         {
             System.Windows.Controls.PasswordBox tb = sender as System.Windows.Controls.PasswordBox;
             IRecordingEvent ev_desc = CreateEvent(MicrosoftAgControlsConsts.TP_MicrosoftAgPasswordBoxNewTextEvent);

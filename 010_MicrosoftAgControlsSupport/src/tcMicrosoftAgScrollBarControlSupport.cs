@@ -20,17 +20,17 @@ namespace MicrosoftAgControlsSupport
 			scroll_bar = (System.Windows.Controls.Primitives.ScrollBar) control;
 			// Listens to Scroll rather than ValueChanged, so only scrolling through the bar itself
 			// is recorded, not Value set from code.
-			scroll_bar.Scroll += new System.Windows.Controls.Primitives.ScrollEventHandler(OnScrollBarValueChanged);
+			scroll_bar.Scroll += new System.Windows.Controls.Primitives.ScrollEventHandler(OnScrollBarScroll);
 		}
 
 
 
 		protected override void DetachFromControlEvents()
 		{
-			scroll_bar.Scroll -= new System.Windows.Controls.Primitives.ScrollEventHandler(OnScrollBarValueChanged);
+			scroll_bar.Scroll -= new System.Windows.Controls.Primitives.ScrollEventHandler(OnScrollBarScroll);
 		}
 
-		private void OnScrollBarValueChanged(System.Object sender, System.Windows.Controls.Primitives.ScrollEventArgs e)
+		private void OnScrollBarScroll(System.Object sender, System.Windows.Controls.Primitives.ScrollEventArgs e)
 		{
 			System.Windows.Controls.Primitives.ScrollBar sb = sender as System.Windows.Controls.Primitives.ScrollBar;
 			IRecordingEvent ev_desc = CreateEvent(MicrosoftAgControlsConsts.CM_ScrollBar_wPosition_Event);

@@ -16,17 +16,17 @@ namespace MicrosoftAgControlsSupport
 		{
 			// A control of another type leaves the field null and the next line throws.
 			m_text_box = control as TextBox;
-			m_text_box.TextChanged += new System.Windows.Controls.TextChangedEventHandler(OnTextBoxTextChangedChanged);
+			m_text_box.TextChanged += new System.Windows.Controls.TextChangedEventHandler(OnTextBoxTextChanged);
 		}
 
 
 
 		protected override void DetachFromControlEvents()
 		{
-			m_text_box.TextChanged -= new System.Windows.Controls.TextChangedEventHandler(OnTextBoxTextChangedChanged);
+			m_text_box.TextChanged -= new System.Windows.Controls.TextChangedEventHandler(OnTextBoxTextChanged);
 		}
 
-		private void OnTextBoxTextChangedChanged(System.Object sender, System.Windows.Controls.TextChangedEventArgs e)
+		private void OnTextBoxTextChanged(System.Object sender, System.Windows.Controls.TextChangedEventArgs e)
 		{
 			TextBox tb = sender as TextBox;
 			// One event per TextChanged; text set from code is recorded as well as typed text.
