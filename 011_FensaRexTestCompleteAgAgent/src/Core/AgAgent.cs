@@ -146,8 +146,8 @@ namespace FensaRex.TestComplete.AgAgent.Core {
                 Type eventProviderType = (Type)ObjectWrapper.Unwrap(type);
                 object providedControl = ObjectWrapper.Unwrap(control);
                 ConstructorInfo ctor = eventProviderType.GetConstructor(new Type[] { });
-                object recordignProviderObject = ctor.Invoke(new object[] { });
-                BaseRecordingProvider eventProvider = recordignProviderObject as BaseRecordingProvider;
+                object recordingProviderObject = ctor.Invoke(new object[] { });
+                BaseRecordingProvider eventProvider = recordingProviderObject as BaseRecordingProvider;
 
                 if (!eventProvider.InitializeRecordingProvider(providedControl, controlObjectMoniker, controlHookObjectKey, this))
                     return null;
@@ -366,17 +366,17 @@ namespace FensaRex.TestComplete.AgAgent.Core {
         }
 
         public ObjectWrapper BoxBoolean(bool value) {
-            object result = (bool)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
 		public ObjectWrapper BoxSByte(sbyte value) {
-            object result = (sbyte)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
 		public ObjectWrapper BoxByte(byte value) {
-            object result = (byte)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
@@ -390,17 +390,17 @@ namespace FensaRex.TestComplete.AgAgent.Core {
 		}
 		
 		public ObjectWrapper BoxInt16(short value) {
-            object result = (short)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
 		public ObjectWrapper BoxUInt16(ushort value) {
-            object result = (ushort)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
 		public ObjectWrapper BoxInt32(int value) {
-            object result = (int)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 
@@ -438,12 +438,12 @@ namespace FensaRex.TestComplete.AgAgent.Core {
 		}
 
 		public ObjectWrapper BoxSingle(float value) {
-            object result = (Single)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
 		public ObjectWrapper BoxDouble(double value) {
-            object result = (Double)value;
+            object result = value;
             return ObjectWrapper.Wrap(result);
 		}
 		
@@ -644,8 +644,8 @@ namespace FensaRex.TestComplete.AgAgent.Core {
             object parentRef = ObjectWrapper.Unwrap(parent);
             if (parentRef != null && !(parentRef is DependencyObject))
                 return null;
-            List<DependencyObject> enumerator = UI.NativeUITreeAgent.NUIObject_GetChildren(parentRef as DependencyObject);
-            return EnumeratorWrapper.Wrap(enumerator.GetEnumerator());
+            List<DependencyObject> children = UI.NativeUITreeAgent.NUIObject_GetChildren(parentRef as DependencyObject);
+            return EnumeratorWrapper.Wrap(children.GetEnumerator());
         }
 
         public bool NUIObject_IsUIElement(ObjectWrapper value) {

@@ -46,13 +46,13 @@ namespace FensaRex.TestComplete.AgAgent.Core
 		}
 		internal static string GuidToString( Guid guid )
 		{
-			string hwnd = guid.ToString();
+			string guidString = guid.ToString();
 
 			// Silverlight doesn't guarantee {} formatting, but we need them.
-			if( hwnd[0] != '{' )
-				hwnd = "{" + hwnd + "}";
+			if( guidString[0] != '{' )
+				guidString = "{" + guidString + "}";
 
-			return hwnd;
+			return guidString;
 		}
 	}
 

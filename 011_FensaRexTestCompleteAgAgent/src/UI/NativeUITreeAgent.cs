@@ -196,12 +196,12 @@ namespace FensaRex.TestComplete.AgAgent.UI
         /// </summary>
         internal static int NUIObject_GetNamingPattern(DependencyObject self, bool canUseName, bool allowSiblingsWithSameName)
         {
-            string canUseNameJustForThis = "";
+            string name = "";
             if (canUseName)
             {
-                canUseNameJustForThis = NUIObject_GetName(self);
-                if (canUseNameJustForThis == null) canUseNameJustForThis = "";
-                if (!string.IsNullOrEmpty(canUseNameJustForThis))
+                name = NUIObject_GetName(self);
+                if (name == null) name = "";
+                if (!string.IsNullOrEmpty(name))
                 {
                     // When duplicates are allowed, any non-empty name settles the pattern with no
                     // sibling scan.
@@ -217,21 +217,21 @@ namespace FensaRex.TestComplete.AgAgent.UI
             if (text == null) text = "";
             // Slot order must match the cgnp constants; both counters start at 0 and include self,
             // so a unique element counts 1.
-            var data = new object[] { canUseName, allowSiblingsWithSameName, canUseNameJustForThis, type, text, 0, 0 };
+            var data = new object[] { canUseName, allowSiblingsWithSameName, name, type, text, 0, 0 };
             DependencyObject parent = NUIObject_GetParent(self);
             // Passing false visits popups before the root, unlike the index walk; this only
             // matters for the counts, which are order independent except for early stopping.
             NUIObject_EnumerateChildren(nuiObject_GetNamingPatternVisitor, data, parent, false);
-            int datacountsameName = (int)data[cgnpSameName];
-            int datacountsameClassAndText = (int)data[cgnpSameClassAndText];
+            int sameNameCount = (int)data[cgnpSameName];
+            int sameClassAndTextCount = (int)data[cgnpSameClassAndText];
             int result;
             if (canUseName)
             {
                 // A name shared by more than one sibling falls back to class and text, with an
                 // index when that is also shared.
-                if (datacountsameName > 1)
+                if (sameNameCount > 1)
                 {
-                    if (datacountsameClassAndText > 1)
+                    if (sameClassAndTextCount > 1)
                         result = cAgNUIObject_NamingPatternByClassAndTextAndIndex;
                     else
                         result = cAgNUIObject_NamingPatternByClassAndText;
@@ -241,7 +241,7 @@ namespace FensaRex.TestComplete.AgAgent.UI
             }
             else
             {
-                if (datacountsameClassAndText > 1)
+                if (sameClassAndTextCount > 1)
                     result = cAgNUIObject_NamingPatternByClassAndTextAndIndex;
                 else
                     result = cAgNUIObject_NamingPatternByClassAndText;
@@ -273,16 +273,16 @@ namespace FensaRex.TestComplete.AgAgent.UI
 
             if (canUseName)
             {
-                string nn = NUIObject_GetName(current);
-                if (nn == null) nn = "";
-                if (nn == name)
+                string currentName = NUIObject_GetName(current);
+                if (currentName == null) currentName = "";
+                if (currentName == name)
                     sameName++;
             }
-            String nt = current.GetType().Name;
-            if (nt == null) nt = "";
-            String text2 = NUIObject_GetText(current);
-            if (text2 == null) text2 = "";
-            if (nt == type && text2 == text)
+            String currentType = current.GetType().Name;
+            if (currentType == null) currentType = "";
+            String currentText = NUIObject_GetText(current);
+            if (currentText == null) currentText = "";
+            if (currentType == type && currentText == text)
                 sameClassAndText++;
             dataArray[cgnpSameName] = sameName;
             dataArray[cgnpSameClassAndText] = sameClassAndText;

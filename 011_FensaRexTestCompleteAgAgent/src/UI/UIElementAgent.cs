@@ -74,8 +74,8 @@ namespace FensaRex.TestComplete.AgAgent.UI
 
 			// The root's own render transform is applied after the transform to it, so bounds
 			// include any scaling or offset set on the root.
-			Transform transform2 = UIElement_RenderTransform(topRenderingComponent);
-			res = GeneralTransform_TransformBounds(transform2, res);
+			Transform rootRenderTransform = UIElement_RenderTransform(topRenderingComponent);
+			res = GeneralTransform_TransformBounds(rootRenderTransform, res);
 
             // Offsets are added after both transforms and before zoom, so zoom scales them too.
             // For example, X 10 with offset 5 and zoom 2 gives 30.

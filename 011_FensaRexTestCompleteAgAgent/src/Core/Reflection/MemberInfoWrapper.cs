@@ -47,7 +47,7 @@ namespace FensaRex.TestComplete.AgAgent.Core.Reflection
 		/// </summary>
 		protected static int GetMemberModifiers( bool isPrivate, bool isPublic, bool isStatic )
 		{
-			int retval = isStatic ? (int)cAgMemberInfo_ModifierStatic : 0;
+			int retval = isStatic ? cAgMemberInfo_ModifierStatic : 0;
 			if( !isPublic )
 			{
 				if( isPrivate )
