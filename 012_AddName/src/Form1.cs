@@ -261,7 +261,7 @@ namespace AddName
             GroupBox3.SuspendLayout();
             GroupBox4.SuspendLayout();
             SuspendLayout();
-            GroupBox1.Controls.Add((System.Windows.Forms.Control)Label1);
+            GroupBox1.Controls.Add(Label1);
             GroupBox1.Location = new System.Drawing.Point(0, 8);
             GroupBox1.Name = "GroupBox1";
             GroupBox1.Size = new System.Drawing.Size(440, 40);
@@ -273,7 +273,7 @@ namespace AddName
             Label1.TabIndex = 0;
             Label1.Text = "The example demonstrates the use of the AddName function of TestComplete.";
             Label1.TextAlign = System.Drawing.ContentAlignment.MiddleCenter;
-            GroupBox2.Controls.Add((System.Windows.Forms.Control)Button1);
+            GroupBox2.Controls.Add(Button1);
             GroupBox2.Location = new System.Drawing.Point(1, 64);
             GroupBox2.Name = "GroupBox2";
             GroupBox2.Size = new System.Drawing.Size(438, 56);
@@ -284,10 +284,10 @@ namespace AddName
             Button1.Size = new System.Drawing.Size(424, 32);
             Button1.TabIndex = 0;
             Button1.Text = "Open the Demo Project and Register a New Name in TestComplete";
-            GroupBox3.Controls.Add((System.Windows.Forms.Control)Label2);
-            GroupBox3.Controls.Add((System.Windows.Forms.Control)TextBox1);
-            GroupBox3.Controls.Add((System.Windows.Forms.Control)Button3);
-            GroupBox3.Controls.Add((System.Windows.Forms.Control)Button2);
+            GroupBox3.Controls.Add(Label2);
+            GroupBox3.Controls.Add(TextBox1);
+            GroupBox3.Controls.Add(Button3);
+            GroupBox3.Controls.Add(Button2);
             GroupBox3.Location = new System.Drawing.Point(0, 136);
             GroupBox3.Name = "GroupBox3";
             GroupBox3.Size = new System.Drawing.Size(440, 128);
@@ -315,10 +315,10 @@ namespace AddName
             Button2.Size = new System.Drawing.Size(424, 24);
             Button2.TabIndex = 0;
             Button2.Text = "Execute Method1_1";
-            GroupBox4.Controls.Add((System.Windows.Forms.Control)Label3);
-            GroupBox4.Controls.Add((System.Windows.Forms.Control)TextBox2);
-            GroupBox4.Controls.Add((System.Windows.Forms.Control)Button4);
-            GroupBox4.Controls.Add((System.Windows.Forms.Control)Button5);
+            GroupBox4.Controls.Add(Label3);
+            GroupBox4.Controls.Add(TextBox2);
+            GroupBox4.Controls.Add(Button4);
+            GroupBox4.Controls.Add(Button5);
             GroupBox4.Location = new System.Drawing.Point(0, 296);
             GroupBox4.Name = "GroupBox4";
             GroupBox4.Size = new System.Drawing.Size(440, 128);
@@ -348,10 +348,10 @@ namespace AddName
             Button5.Text = "Execute Method2_1";
             AutoScaleBaseSize = new System.Drawing.Size(5, 13);
             ClientSize = new System.Drawing.Size(448, 429);
-            Controls.Add((System.Windows.Forms.Control)GroupBox4);
-            Controls.Add((System.Windows.Forms.Control)GroupBox3);
-            Controls.Add((System.Windows.Forms.Control)GroupBox2);
-            Controls.Add((System.Windows.Forms.Control)GroupBox1);
+            Controls.Add(GroupBox4);
+            Controls.Add(GroupBox3);
+            Controls.Add(GroupBox2);
+            Controls.Add(GroupBox1);
             FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog;
             Name = "Form1";
             StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen;
@@ -393,19 +393,19 @@ namespace AddName
                     localObjectVar = CreateWrapper(MyClass1);
                     globalObjectVar = CreateWrapper(MyClass2);
                     // Add a new name in TestComplete: a name stub for an object declared in a test script of local scope
-                    object[] _argument0 = new object[] { "LocalObjectVar", false, localObjectVar };
+                    object[] localNameArgs = new object[] { "LocalObjectVar", false, localObjectVar };
                     // Only the third argument is passed by reference; the runtime writes it back
                     // if the callee changed it.
-                    bool[] _copyBack0 = new bool[] { false, false, true };
-                    NewLateBinding.LateCall(Connect.Manager(), null, "AddName", _argument0, null, null, _copyBack0, true);
+                    bool[] localNameCopyBack = new bool[] { false, false, true };
+                    NewLateBinding.LateCall(Connect.Manager(), null, "AddName", localNameArgs, null, null, localNameCopyBack, true);
                     // Picks up any replacement object returned through the by-reference argument,
                     // so the finally block releases that one.
-                    if(_copyBack0[2]) localObjectVar = _argument0[2];
+                    if(localNameCopyBack[2]) localObjectVar = localNameArgs[2];
                     // Add a new name in TestComplete: a name stub for an object declared in a test script of global scope
-                    object[] _argument1 = new object[] { "GlobalObjectVar", true, globalObjectVar };
-                    bool[] _copyBack1 = new bool[] { false, false, true };
-                    NewLateBinding.LateCall(Connect.Manager(), null, "AddName", _argument1, null, null, _copyBack1, true);
-                    if(_copyBack1[2]) globalObjectVar = _argument1[2];
+                    object[] globalNameArgs = new object[] { "GlobalObjectVar", true, globalObjectVar };
+                    bool[] globalNameCopyBack = new bool[] { false, false, true };
+                    NewLateBinding.LateCall(Connect.Manager(), null, "AddName", globalNameArgs, null, null, globalNameCopyBack, true);
+                    if(globalNameCopyBack[2]) globalObjectVar = globalNameArgs[2];
                     // Reached only when both AddName calls returned without throwing.
                     FTCStart = true;
                 }
@@ -461,11 +461,11 @@ namespace AddName
             if ((FTCStart) & (TCProcess.Length > 0))
             {
                 // Remove the added names from TestComplete
-                object[] _argument0 = new object[] { "LocalObjectVar" };
+                object[] localNameArgs = new object[] { "LocalObjectVar" };
                 // Names must match the ones passed to AddName exactly, or they stay registered.
-                NewLateBinding.LateCall(Connect.Manager(), null, "RemoveName", _argument0, null, null, null, true);
-                object[] _argument1 = new object[] { "GlobalObjectVar" };
-                NewLateBinding.LateCall(Connect.Manager(), null, "RemoveName", _argument1, null, null, null, true);
+                NewLateBinding.LateCall(Connect.Manager(), null, "RemoveName", localNameArgs, null, null, null, true);
+                object[] globalNameArgs = new object[] { "GlobalObjectVar" };
+                NewLateBinding.LateCall(Connect.Manager(), null, "RemoveName", globalNameArgs, null, null, null, true);
             }
         }
     }

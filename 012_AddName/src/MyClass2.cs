@@ -25,13 +25,13 @@ namespace AddName
             ShowMessage("Method2_2 is called: " + Param1, true);
         }
         /// <summary>
-        /// X chooses the log entry type: true writes a normal message, false an error entry, so
+        /// asMessage chooses the log entry type: true writes a normal message, false an error entry, so
         /// Method2_1 always logs as an error.
         /// </summary>
-        void ShowMessage(string Msg, bool X)
+        void ShowMessage(string Msg, bool asMessage)
         {
             object log = NewLateBinding.LateGet(Connect.TC(), null, "Log", new object[0], null, null, null);
-            if (X)
+            if (asMessage)
             {
                 NewLateBinding.LateCall(log, null, "Message", new object[] { Msg }, null, null, null, true);
             }
