@@ -32,7 +32,7 @@ err_:
     ''' </summary>
     Sub TestLog()
 
-        Dim VarArray, Node, Obj, Root, errors, oldformat
+        Dim VarArray, Node, Obj, Root, desktopPicture, oldformat
 
         ' Post a message
         Log.Message("A message")
@@ -179,18 +179,18 @@ err_:
 
             ' A full desktop screenshot, attached to the error, warning and event count messages;
             ' the image and message counts pass 0 instead.
-            errors = Sys.desktop.Picture
+            desktopPicture = Sys.desktop.Picture
             ' Create variant array for the ErrorCount, WarningCount, EventCount (and other) counters
             ' The CreateVariantArray function is used here to make the code VBScript compatible
             VarArray = BuiltIn.CreateVariantArray(0, 0)
             VarArray(0) = Log.ErrCount
             ' The last argument places each count message in "Second folder" without pushing it.
-            Log.Message(Utilities.Format("Error Count = %d", VarArray), "", 300, oldformat, errors, Node)
+            Log.Message(Utilities.Format("Error Count = %d", VarArray), "", 300, oldformat, desktopPicture, Node)
 
             VarArray(0) = Log.WrnCount
-            Log.Message(Utilities.Format("Warning Count = %d", VarArray), "", 300, oldformat, errors, Node)
+            Log.Message(Utilities.Format("Warning Count = %d", VarArray), "", 300, oldformat, desktopPicture, Node)
             VarArray(0) = Log.EvnCount
-            Log.Message(Utilities.Format("Event Count = %d", VarArray), "", 300, oldformat, errors, Node)
+            Log.Message(Utilities.Format("Event Count = %d", VarArray), "", 300, oldformat, desktopPicture, Node)
             VarArray(0) = Log.ImgCount
             Log.Message(Utilities.Format("Image Count = %d", VarArray), "", 300, oldformat, 0, Node)
             VarArray(0) = Log.MsgCount
