@@ -28,8 +28,8 @@ Public Class Form1
         ' depend on the connection.
         AxEventControl1.AttachToTestComplete()
         Dim var_Answer, obj_Notepad
-        Dim int_Res As String
-        int_Res = Sys.OSInfo.Name
+        Dim str_OSName As String
+        str_OSName = Sys.OSInfo.Name
 
         Log.Message("A message")
         Log.Error("An error with the lowest priority", "", 100)
@@ -44,7 +44,7 @@ Public Class Form1
                 obj_Notepad.Activate()
 
                 ' The About menu item carries trailing dots only when the OS name is "WinNT".
-                If int_Res = "WinNT" Then
+                If str_OSName = "WinNT" Then
                     obj_Notepad.MainMenu.Click("Help|About Notepad...")
                 Else
                     obj_Notepad.MainMenu.Click("Help|About Notepad")
