@@ -216,7 +216,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 // The open generic part must be given in its CLR form, with its arity suffix, for
                 // example "System.Collections.Generic.List`1". Otherwise the search finds nothing.
                 String genericTypeName = typeName.Substring(0, pos);
-                String[] genericAgrs;
+                String[] genericArgs;
                 if (typeName.IndexOf(",") != -1)
                 {
                     // Get nummber of ,
@@ -229,7 +229,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                     }
                     // The array gets one slot more than the number of commas. For "X`2<A,B>" there
                     // is one comma, so there are two slots.
-                    genericAgrs = new String[num + 1];
+                    genericArgs = new String[num + 1];
                     int start_pos = pos + 1;
                     int a = 0;
                     while (true)
@@ -245,7 +245,7 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                         // Spaces are kept as they are, so "A, B" yields " B", which will not
                         // resolve. Nested generic arguments that contain commas are also split
                         // wrongly.
-                        genericAgrs.SetValue(typeName.Substring(start_pos, end - start_pos), a++);
+                        genericArgs.SetValue(typeName.Substring(start_pos, end - start_pos), a++);
                         if (end >= typeName.Length - 1)
                             break;
 
@@ -254,8 +254,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 }
                 else
                 {
-                    genericAgrs = new String[1];
-                    genericAgrs[0] = typeName.Substring(pos + 1, typeName.IndexOf('>') - pos - 1);
+                    genericArgs = new String[1];
+                    genericArgs[0] = typeName.Substring(pos + 1, typeName.IndexOf('>') - pos - 1);
                 }
 
                 Type type = FindType(genericTypeName);
@@ -263,22 +263,22 @@ namespace FensaRex.TestComplete.ThirdPartyControls
                 {
                     return null;
                 }
-                Type[] argTypes = new Type[genericAgrs.Length];
-                for (int i = 0; i < genericAgrs.Length; i++)
+                Type[] argTypes = new Type[genericArgs.Length];
+                for (int i = 0; i < genericArgs.Length; i++)
                 {
-                    argTypes.SetValue(FindType(genericAgrs[i]), i);
+                    argTypes.SetValue(FindType(genericArgs[i]), i);
                 }
 
                 object[] Params = new object[] { argTypes };
                 // This calls MakeGenericType through reflection on the runtime Type.
                 Type typeT = type.GetType();
                 MethodInfo methodInfo = typeT.GetMethod("MakeGenericType");
-                Type genericHashSetType = (Type)methodInfo.Invoke(type, Params);
-                return genericHashSetType;
+                Type genericType = (Type)methodInfo.Invoke(type, Params);
+                return genericType;
             }
 
-            Assembly[] assemblyes = AppDomain.CurrentDomain.GetAssemblies();
-            foreach (Assembly assembly in assemblyes)
+            Assembly[] assemblies = AppDomain.CurrentDomain.GetAssemblies();
+            foreach (Assembly assembly in assemblies)
             {
                 Type t = assembly.GetType(typeName);
                 if (t != null)
@@ -417,8 +417,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls
         {
             Type t = null;
             AppDomain domain = AppDomain.CurrentDomain;
-            Assembly[] assemblyes = domain.GetAssemblies();
-            foreach (Assembly assembly in assemblyes)
+            Assembly[] assemblies = domain.GetAssemblies();
+            foreach (Assembly assembly in assemblies)
             {
                 try
                 {

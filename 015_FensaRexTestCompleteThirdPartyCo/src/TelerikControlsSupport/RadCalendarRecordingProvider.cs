@@ -25,21 +25,21 @@ namespace FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport
             Type obj_type = e.GetType();
             PropertyInfo info = obj_type.GetProperty("PropertyName");
             Object res = info.GetValue(e, null);
-            String pn = (String)res;
+            String propertyName = (String)res;
             // Every other property change is ignored, so nothing is recorded for it.
-            if (pn != "FocusedDate")
+            if (propertyName != "FocusedDate")
                 return;
             IRecordingEvent evt = CreateEvent(ControlEventType.TP_TelerikRadCalendarDateChangedEvent);
            
             obj_type = sender.GetType();
             // The property is read by the name that was just checked, so this is always
             // FocusedDate on the sender.
-            info = obj_type.GetProperty(pn);
-            Object res1 = info.GetValue(sender, null);
+            info = obj_type.GetProperty(propertyName);
+            Object dateValue = info.GetValue(sender, null);
             // Throws if FocusedDate is not a DateTime. The wrapper's catch block then swallows the
             // exception, and no event is recorded.
-            DateTime inf = (DateTime)res1;
-            evt.SetData(ControlEventType.TP_CalendarSelectedDate, inf);
+            DateTime date = (DateTime)dateValue;
+            evt.SetData(ControlEventType.TP_CalendarSelectedDate, date);
             RecordEvent(evt);
         }
     }

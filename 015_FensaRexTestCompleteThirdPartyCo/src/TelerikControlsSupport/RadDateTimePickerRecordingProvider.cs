@@ -27,10 +27,10 @@ namespace FensaRex.TestComplete.ThirdPartyControls.TelerikControlsSupport
 
             Type obj_type = sender.GetType();
             PropertyInfo info = obj_type.GetProperty("Value");
-            Object res1 = info.GetValue(sender, null);
+            Object dateValue = info.GetValue(sender, null);
             // The unboxing assumes Value is a non-null DateTime.
-            DateTime inf = (DateTime)res1;
-            evt.SetData(ControlEventType.TP_CalendarSelectedDate, inf);
+            DateTime date = (DateTime)dateValue;
+            evt.SetData(ControlEventType.TP_CalendarSelectedDate, date);
             RecordEvent(evt);
         }
     }
