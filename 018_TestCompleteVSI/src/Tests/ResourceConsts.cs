@@ -39,8 +39,8 @@ namespace TestComplete.VSI.Tests
         public const string TestCompleteResultToolWindowID = @"D31C496F-0694-486d-9AC4-ABCAA433838B";
 
         /// <summary>
-        /// These duplicate the literals returned by the editor control's FileExtension and
-        /// FilterName, and the project filter; keep them in step.
+        /// The editor control's FileExtension and FilterName, the editor caption and the filter
+        /// of the project file dialog.
         /// </summary>
         public const string TestFileExtension           = ".tc8test";
         public const string TestFileFilterName          = "TestComplete 8 Test";

@@ -171,8 +171,8 @@ namespace TestComplete.VSI.Tests
 			}
 
 			Guid clsid = comType.GUID;
-			Guid IID_Unknown = new Guid(IID_TestComplete);
-			Guid IID_ProjectSuiteManager = new Guid(TestCompleteConnector.IID_ProjectSuiteManager);
+			Guid testCompleteIID = new Guid(IID_TestComplete);
+			Guid projectSuiteManagerIID = new Guid(IID_ProjectSuiteManager);
 
 			try
 			{
@@ -186,7 +186,7 @@ namespace TestComplete.VSI.Tests
 				try
 				{
 					// The instance was started here, so this connector owns quitting it.
-					comServer = TestCompleteConnector.CoCreateInstance(ref clsid, null, (LOCAL_SERVER | INPROC_SERVER), ref IID_Unknown);
+					comServer = TestCompleteConnector.CoCreateInstance(ref clsid, null, (LOCAL_SERVER | INPROC_SERVER), ref testCompleteIID);
 					needCallQuit = true;
 				}
 				catch
@@ -247,7 +247,7 @@ namespace TestComplete.VSI.Tests
 
 					// "as" yields null on a mismatch, so true can be returned while Initialized is
 					// still false.
-					projectSuiteManager = baseManager.get_Managers(IID_ProjectSuiteManager) as ItcProjectSuiteManager;
+					projectSuiteManager = baseManager.get_Managers(projectSuiteManagerIID) as ItcProjectSuiteManager;
 
 					return true;
 				}
@@ -268,9 +268,9 @@ namespace TestComplete.VSI.Tests
 
 		/// <summary>
 		/// Dispose and the finalizer share this path. The integration use count is decremented
-		/// first, so cc is known before Quit is decided. Managers are released before comManager
-		/// and comServer. Only a connection that counted lowers the count, and only the last one
-		/// quits the server and revokes the filter.
+		/// first, so useCount is known before Quit is decided. Managers are released before
+		/// comManager and comServer. Only a connection that counted lowers the count, and only the
+		/// last one quits the server and revokes the filter.
 		/// </summary>
 		void Dispose(bool disposing)
 		{
@@ -280,7 +280,7 @@ namespace TestComplete.VSI.Tests
 					? System.Threading.Interlocked.Decrement(ref TestCompleteConnector.comObjectRefCount)
 					: System.Threading.Volatile.Read(ref TestCompleteConnector.comObjectRefCount)) <= 0;
 
-				int cc = 0;
+				int useCount = 0;
 
 				if (this.integrationManager != null)
 				{
@@ -289,7 +289,7 @@ namespace TestComplete.VSI.Tests
 						ItcTestIntegrationManager itIntegrationManager = (ItcTestIntegrationManager)integrationManager;
 						// A non-zero count means other clients still use the instance, so it is
 						// not quit.
-						cc = itIntegrationManager.DecrementUseCount();
+						useCount = itIntegrationManager.DecrementUseCount();
 						System.Runtime.InteropServices.Marshal.ReleaseComObject(itIntegrationManager);
 						itIntegrationManager = null;
 					}
@@ -316,7 +316,7 @@ namespace TestComplete.VSI.Tests
 
 				if (this.comManager != null)
 				{
-					if (needCallQuit && cc == 0 && last)
+					if (needCallQuit && useCount == 0 && last)
 					{
 						// Looked up before Quit. Only a single match by name is waited for; with
 						// several, no process is waited for.
@@ -324,11 +324,11 @@ namespace TestComplete.VSI.Tests
 
 						if (this._product == TCClientApp.TestComplete)
 						{
-							processes = System.Diagnostics.Process.GetProcessesByName("TestComplete");
+							processes = System.Diagnostics.Process.GetProcessesByName(TestCompleteConsts.TestCompleteExeName);
 						}
 						else if (this._product == TCClientApp.TestExecute)
 						{
-							processes = System.Diagnostics.Process.GetProcessesByName("TestExecute");
+							processes = System.Diagnostics.Process.GetProcessesByName(TestCompleteConsts.TestExecuteExeName);
 						}
 
 						if (processes != null && processes.Length == 1) process = processes[0];
@@ -436,7 +436,7 @@ namespace TestComplete.VSI.Tests
 			{
 				if (this.BaseManager.State != AQ_MAINMANAGER_STATE.msActive)
 				{
-					ErrorString = "TestComplete or TestExecute is unable to open the project now. Please try again later.";
+					ErrorString = TestCompleteMessages.TCIsNotReadyOpen;
 					return false;
 				}
 
@@ -453,12 +453,12 @@ namespace TestComplete.VSI.Tests
 						// In silent run mode the message adds the log path.
 						if (this.BaseManager.RunMode == TaqRunMode.rmSilent)
 						{
-							ErrorString = String.Format("Unable to open the project {0}.\nSee the silent mode log at \"{1}\" to determine the reason.",
+							ErrorString = String.Format(TestCompleteMessages.CantOpenProject_Silent,
 								TCProjectFile, SilentLogPath);
 						}
 						else
 						{
-							ErrorString = String.Format("Unable to open the project {0}.", TCProjectFile);
+							ErrorString = String.Format(TestCompleteMessages.CantOpenProject, TCProjectFile);
 						}
 						return false;
 					}
@@ -467,12 +467,12 @@ namespace TestComplete.VSI.Tests
 				{
 					if (this.BaseManager.RunMode == TaqRunMode.rmSilent)
 					{
-						ErrorString = String.Format("Unable to open the project {0}.\nSee the silent mode log at \"{1}\" to determine the reason.",
+						ErrorString = String.Format(TestCompleteMessages.CantOpenProject_Silent,
 							TCProjectFile, SilentLogPath);
 					}
 					else
 					{
-						ErrorString = String.Format("Unable to open the project {0}.", TCProjectFile);
+						ErrorString = String.Format(TestCompleteMessages.CantOpenProject, TCProjectFile);
 					}
 					return false;
 				}

@@ -9,11 +9,12 @@ namespace TestComplete.VSI.Tests{
   [
 	  Guid("002B5141-747B-46f4-B46B-74F56D21860E"),
 	  ProvideLoadKey("standard", "8", "TestComplete", "FensaRex Corp", 500),
-	  DefaultRegistryRoot("Software\\Microsoft\\VisualStudio\\9.0"),
+	  DefaultRegistryRoot(TestCompleteConsts.DefaultRegistryRoot),
 	  ProvideToolWindow(typeof(TestCompleteResultViewHost), Orientation = ToolWindowOrientation.Left, Style = VsDockStyle.MDI),
     ProvideServiceForTestType(typeof(TestCompleteTest), typeof(STestCompleteTestService)),
     RegisterTestType(typeof(TestCompleteTest), typeof(TestCompleteTip), typeof(TestCompleteTestEditorFactory),
-      100, new string[] { ".tc8test" }, new int[] { 104 }, 101, 105)
+      100, new string[] { TestCompleteConsts.TestFileExtension }, new int[] { TestCompleteResource.TestIcon },
+      TestCompleteResource.TestName, TestCompleteResource.TestEditorCaption)
   ]
   public class TestCompletePackage: Package
   {

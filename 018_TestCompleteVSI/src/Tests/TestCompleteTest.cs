@@ -16,7 +16,7 @@ namespace TestComplete.VSI.Tests
   /// of the project's test tree with enabled flags and its hash.
   /// </summary>
   [Serializable]
-  [Guid("2789B123-00E8-4aa3-B68D-9FBAB6DCB2E1")]
+  [Guid(TestCompleteConsts.TestTypeID)]
   public class TestCompleteTest : TestElement, IXmlTestStoreCustom
   {
     [PersistenceElementName("TestComplete_Project_File")]
@@ -150,7 +150,7 @@ namespace TestComplete.VSI.Tests
     /// </summary>
     public string NamespaceUri
     {
-      get { return "http://fensarex.com/schemas/VisualStudio/TestCompleteTest/2009/10"; }
+      get { return TestCompleteConsts.XmlNamespaceUri; }
     }
 
     #endregion
@@ -247,7 +247,7 @@ namespace TestComplete.VSI.Tests
       {
         if (!connector.Initialized)
         {
-          errorString = string.Format("Cannot initialize {0}", TestCompleteConsts.GetProductName(this.clientApp));
+          errorString = string.Format(TestCompleteConsts.CannotInitializeProduct, TestCompleteConsts.GetProductName(this.clientApp));
           return false;
         }
         

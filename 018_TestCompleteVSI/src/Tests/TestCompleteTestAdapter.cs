@@ -79,13 +79,12 @@ namespace TestComplete.VSI.Tests
 
           if (!connector.Initialized)
           {
-            string errorString = string.Format("Cannot initialize {0}", TestCompleteConsts.GetProductName(tcTest.ClientApp));
+            string errorString = string.Format(TestCompleteConsts.CannotInitializeProduct, TestCompleteConsts.GetProductName(tcTest.ClientApp));
             throw new ApplicationException(errorString);
           }
 
-          string errMessage = tcTest.TestCompleteProjectFile;
+          string projectFile = tcTest.TestCompleteProjectFile;
 
-          string testThashA = tcTest.Configuration.ConfigHash;
           // Restored in the inner finally so the tool returns to its previous run mode, also when
           // the project is missing, fails to open or has changed.
           TaqRunMode oldRunMode = connector.BaseManager.RunMode;
@@ -116,7 +115,7 @@ namespace TestComplete.VSI.Tests
               // match; the run is refused.
               if (tcTest.Configuration.ConfigHash != oldConfig.GetConfigHash())
                   throw new ApplicationException(
-                      string.Format("TestComplete project {0} changed.", errMessage));
+                      string.Format("TestComplete project {0} changed.", projectFile));
 
               tcTest.Configuration.ApplyToConfig(tcConfig);
               tiManager.SetTestConfig(tcConfig);
@@ -134,7 +133,7 @@ namespace TestComplete.VSI.Tests
               // GetTempFileName creates the file; deleting it keeps only a unique name, so
               // File.Exists below shows whether the export wrote the log.
               File.Delete(logPath);
-              ((ItcTestIntegrationManager)(connector.IntegrationManager)).ExportLastResult("{C32B59B0-6AD4-4921-A545-021C7B76E526}", logPath, true);
+              tiManager.ExportLastResult(TestCompleteConsts.ExportResultAdapter, logPath, true);
               if (File.Exists(logPath))
               {
                   result.ResultFileName = logPath;
@@ -147,7 +146,7 @@ namespace TestComplete.VSI.Tests
                   // Only errors fail the test; warnings alone still pass.
                   if (errors > 0)
                   {
-                      result.ErrorMessage = "Test results contain errors";
+                      result.ErrorMessage = TestCompleteConsts.TestCompleteResultHasError;
                       result.Outcome = TestOutcome.Failed;
                   }
                   else
@@ -158,7 +157,7 @@ namespace TestComplete.VSI.Tests
               {
                   // Error rather than Failed, since no verdict is available; the non-breaking
                   // space keeps the quoted path attached to the text.
-                  result.ErrorMessage = string.Format("Unable to get the test results. To get more information, see the log in the\u00A0\"{0}\" file.", connector.SilentLogPath);
+                  result.ErrorMessage = string.Format(TestCompleteMessages.NoResults, connector.SilentLogPath);
                   result.Outcome = TestOutcome.Error;
               }
             }

@@ -13,7 +13,7 @@ namespace TestComplete.VSI.Tests
   /// configuration and every item.
   /// </summary>
   [Serializable]
-  [Guid("C206B422-85B5-4e22-8C17-79628175BBB6")]
+  [Guid(TestCompleteConsts.TestContainerID)]
   internal class TestContainer
   {
     protected List<TestsConfigurationItem> tests = new List<TestsConfigurationItem>();
@@ -111,7 +111,7 @@ namespace TestComplete.VSI.Tests
   /// Root of the test tree; ConfigHash identifies the project config it was read from.
   /// </summary>
   [Serializable]
-  [Guid("E6B9D3D0-2BA5-4ea4-BCA6-4C9B10775559")]
+  [Guid(TestCompleteConsts.TestConfigID)]
   internal class TestsConfiguration : TestContainer, ICloneable
   {
     [PersistenceElementName("ConfigHash")]
@@ -344,9 +344,9 @@ namespace TestComplete.VSI.Tests
       projectFileNameAttribute.Value = tcTest.TestCompleteProjectFile;
       rootElement.Attributes.Append(projectFileNameAttribute);
 
-      XmlAttribute cliantAppName = document.CreateAttribute(clientAppNameAttrib);
-      cliantAppName.Value = tcTest.ClientApp.ToString();
-      rootElement.Attributes.Append(cliantAppName);
+      XmlAttribute clientAppNameAttribute = document.CreateAttribute(clientAppNameAttrib);
+      clientAppNameAttribute.Value = tcTest.ClientApp.ToString();
+      rootElement.Attributes.Append(clientAppNameAttribute);
 
       
       XmlElement configElement = document.CreateElement(configTestElementName);

@@ -66,12 +66,12 @@ namespace TestComplete.VSI.Tests
 
         public override string FileExtension
         {
-            get { return ".tc8test"; }
+            get { return TestCompleteConsts.TestFileExtension; }
         }
 
         public override string FilterName
         {
-            get { return "TestComplete 8 Test"; }
+            get { return TestCompleteConsts.TestFileFilterName; }
         }
 
         /// <summary>
@@ -196,7 +196,7 @@ namespace TestComplete.VSI.Tests
             {
                 selectDialog.InitialDirectory = Path.GetDirectoryName(CurrentEditingTest.TestCompleteProjectFile);
             }
-            selectDialog.Filter = "TestComplete 8 project (*.mds; *.pjs)|*.mds;*.pjs|All files (*.*)|*.*";
+            selectDialog.Filter = TestCompleteConsts.TestCompleteProjectFilter;
             selectDialog.FilterIndex = 0;
             selectDialog.RestoreDirectory = true;
             selectDialog.ValidateNames = true;
@@ -291,13 +291,13 @@ namespace TestComplete.VSI.Tests
         {
             if (e.Button == MouseButtons.Left)
             {
-                DevExpress.XtraTreeList.TreeListHitInfo hi = testTreeView.GetHitInfo(new Point(e.X, e.Y));
-                if (hi.HitInfoType == DevExpress.XtraTreeList.HitInfoType.StateImage)
+                DevExpress.XtraTreeList.TreeListHitInfo hitInfo = testTreeView.GetHitInfo(new Point(e.X, e.Y));
+                if (hitInfo.HitInfoType == DevExpress.XtraTreeList.HitInfoType.StateImage)
                 {
                     testTreeView.BeginUpdate();
                     try
                     {
-                        SetNodeActive(hi.Node, !GetConfigItem(hi.Node).Enabled);
+                        SetNodeActive(hitInfo.Node, !GetConfigItem(hitInfo.Node).Enabled);
                     }
                     finally
                     {

@@ -9,7 +9,7 @@ namespace TestComplete.VSI.Tests
 	/// <summary>
 	/// Registered by this Guid, which is also passed to every pane it creates.
 	/// </summary>
-	[Guid("1DC9FBDA-DFBA-4ec2-AB84-977250FB348D")]
+	[Guid(TestCompleteConsts.TestCompleteTestEditorFactoryID)]
 	class TestCompleteTestEditorFactory : EditorFactory
 	{
 		public TestCompleteTestEditorFactory()
@@ -20,7 +20,7 @@ namespace TestComplete.VSI.Tests
 		{
 			get
 			{
-				return "TestComplete 8 Test";
+				return TestCompleteConsts.TestEditorCaption;
 			}
 		}
 

@@ -5,7 +5,7 @@ using Microsoft.VisualStudio.TestTools.Common;
 
 namespace TestComplete.VSI.Tests
 {
-	[Guid("AC99F591-D289-479d-8AC0-6CF37FF3C001")]
+	[Guid(TestCompleteConsts.TipID)]
 	public class TestCompleteTip : ITip, IDisposable
 	{
 		private ITmi tmi = null;

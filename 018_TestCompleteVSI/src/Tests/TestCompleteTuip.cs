@@ -48,8 +48,8 @@ namespace TestComplete.VSI.Tests
       // An empty logical view Guid asks the project for the item's primary view.
       IVsProject3 project = uiBlob.VSHierarchy as IVsProject3;
       IVsWindowFrame windowFrame;
-      Guid GUID_EditorCodeView = Guid.Empty;
-      project.OpenItem(uiBlob.ItemId, ref GUID_EditorCodeView, IntPtr.Zero, out windowFrame);
+      Guid primaryViewGuid = Guid.Empty;
+      project.OpenItem(uiBlob.ItemId, ref primaryViewGuid, IntPtr.Zero, out windowFrame);
     }
 
     /// <summary>
