@@ -711,10 +711,10 @@ internal class Utilities
 	/// </summary>
 	public static string GuidToString(Guid guid)
 	{
-		string xCC_MemberName = guid.ToString();
-		if (xCC_MemberName[0] != '{')
-			xCC_MemberName = "{" + xCC_MemberName + "}";
-		return xCC_MemberName;
+		string guidString = guid.ToString();
+		if (guidString[0] != '{')
+			guidString = "{" + guidString + "}";
+		return guidString;
 	}
 };
 
