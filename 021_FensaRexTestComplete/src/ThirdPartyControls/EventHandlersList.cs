@@ -222,23 +222,23 @@ namespace FensaRex.TestComplete.ThirdPartyControls
           int argument_index = 0;
           for (;;)
           {
-            int name_length = typeName.IndexOf(',', current_index);
-            if (name_length == -1)
+            int name_end = typeName.IndexOf(',', current_index);
+            if (name_end == -1)
             {
-              name_length = typeName.Length - 1;
+              name_end = typeName.Length - 1;
             }
 
             generic_arguments.SetValue(
-              typeName.Substring(current_index, name_length - current_index), 
+              typeName.Substring(current_index, name_end - current_index), 
               argument_index++);
 
             // Stops once the final argument, the one reaching the closing '>', has been taken.
-            if (name_length >= typeName.Length - 1)
+            if (name_end >= typeName.Length - 1)
             {
               break;
             }
 
-            current_index = name_length + 1;
+            current_index = name_end + 1;
           }
         }
         else
@@ -268,8 +268,8 @@ namespace FensaRex.TestComplete.ThirdPartyControls
 
         // MakeGenericType is invoked by reflection on the runtime type of the resolved generic
         // type. It gets the argument types as one Type[] parameter.
-        Type typeElementType = generic_type.GetType();
-        MethodInfo MakeGenericTypeMethod = typeElementType.GetMethod(
+        Type runtimeType = generic_type.GetType();
+        MethodInfo MakeGenericTypeMethod = runtimeType.GetMethod(
           "MakeGenericType");
         Type closedType = (Type)MakeGenericTypeMethod.Invoke(
           generic_type, parameters);
