@@ -16,9 +16,7 @@ namespace Elrevia.Vcl
 		internal Elrevia.Vcl.TCanvas FCanvas;
 		internal Elrevia.Vcl.TCanvas GetCanvas()
 		{
-			Elrevia.Vcl.TCanvas tmp1 = default(Elrevia.Vcl.TCanvas);
-			tmp1 = this.FCanvas;
-			return tmp1;
+			return this.FCanvas;
 		}
 		[Elrevia.Delphi.MessageMethod(15)]
 		public virtual void WMPaint(ref Elrevia.Vcl.TWMPaint Message)
@@ -49,9 +47,7 @@ namespace Elrevia.Vcl
 		{
 			get
 			{
-				Elrevia.Vcl.TCanvas tmp2 = default(Elrevia.Vcl.TCanvas);
-				tmp2 = GetCanvas();
-				return tmp2;
+				return GetCanvas();
 			}
 		}
 		public TGraphicControl(System.ComponentModel.Component AOwner) : base(AOwner)
@@ -82,24 +78,22 @@ namespace Elrevia.Vcl
 		}
 		#pragma warning disable 0414
 		[System.CLSCompliant(false), System.Runtime.InteropServices.ComVisibleAttribute(false)]
-		public new class tg : Elrevia.Vcl.TControl.tg
+		public new class _Class : Elrevia.Vcl.TControl._Class
 		{
-			public static new readonly Elrevia.Vcl.TGraphicControl.tg bco;
-			public tg()
+			public static new readonly Elrevia.Vcl.TGraphicControl._Class _Class_Var;
+			public _Class()
 			{
 				this.FInstanceTypeHandle = typeof(Elrevia.Vcl.TGraphicControl).TypeHandle;
-				this.FClassParent = Elrevia.Vcl.TControl.tg.bco;
+				this.FClassParent = Elrevia.Vcl.TControl._Class._Class_Var;
 			}
-			static tg()
+			static _Class()
 			{
-				bco = new Elrevia.Vcl.TGraphicControl.tg();
+				_Class_Var = new Elrevia.Vcl.TGraphicControl._Class();
 				RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.TGraphicControl).TypeHandle);
 			}
-			public override object __n44d8890f883820620ec58307(System.ComponentModel.Component AOwner)
+			public override object __Create(System.ComponentModel.Component AOwner)
 			{
-				object tmp4 = default(object);
-				tmp4 = new Elrevia.Vcl.TGraphicControl(AOwner);
-				return tmp4;
+				return new Elrevia.Vcl.TGraphicControl(AOwner);
 			}
 		}
 		#pragma warning restore 0414

@@ -21,18 +21,18 @@ namespace Orders.Units
         public static void Main()
         {
             Elrevia.Vcl.Units.Forms.Application.Initialize();
-            Elrevia.Vcl.TApplication i = Elrevia.Vcl.Units.Forms.Application;
-            UMain.TMainForm.wr l = UMain.TMainForm.wr.bfz;
-            object d = UMain.Units.UMain.mainform;
+            Elrevia.Vcl.TApplication mainFormApplication = Elrevia.Vcl.Units.Forms.Application;
+            UMain.TMainForm._Class mainFormClass = UMain.TMainForm._Class._Class_Var;
+            object mainForm = UMain.Units.UMain.mainform;
             // In VCL the first form created becomes the main form, so this call stays ahead of the
             // order-entry form's.
-            i.CreateForm(l, ref d);
-            UMain.Units.UMain.mainform = d as UMain.TMainForm;
-            Elrevia.Vcl.TApplication p = Elrevia.Vcl.Units.Forms.Application;
-            UOrderFrm.TOrderFrm.yo r = UOrderFrm.TOrderFrm.yo.bhw;
-            object f = UOrderFrm.Units.UOrderFrm.OrderFrm;
-            p.CreateForm(r, ref f);
-            UOrderFrm.Units.UOrderFrm.OrderFrm = f as UOrderFrm.TOrderFrm;
+            mainFormApplication.CreateForm(mainFormClass, ref mainForm);
+            UMain.Units.UMain.mainform = mainForm as UMain.TMainForm;
+            Elrevia.Vcl.TApplication orderFrmApplication = Elrevia.Vcl.Units.Forms.Application;
+            UOrderFrm.TOrderFrm._Class orderFrmClass = UOrderFrm.TOrderFrm._Class._Class_Var;
+            object orderFrm = UOrderFrm.Units.UOrderFrm.OrderFrm;
+            orderFrmApplication.CreateForm(orderFrmClass, ref orderFrm);
+            UOrderFrm.Units.UOrderFrm.OrderFrm = orderFrm as UOrderFrm.TOrderFrm;
             Elrevia.Vcl.Units.Forms.Application.Run();
         }
 

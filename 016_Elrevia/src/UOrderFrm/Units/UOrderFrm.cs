@@ -26,28 +26,28 @@ namespace UOrderFrm.Units
         {
             // Product is a value type, so assigning each local into its array slot copies the
             // fields; the Name array reference is shared, not copied.
-            Product d, f, i;
-            Product[] l = new Product[3];
-            ref Product p = ref l[0];
-            d.Name = new byte[21];
+            Product myMoney, familyAlbum, screenSaver;
+            Product[] products = new Product[3];
+            ref Product firstSlot = ref products[0];
+            myMoney.Name = new byte[21];
             // Every Name array here is exactly 21 bytes long.
-            d.Name = new byte[] { ((byte)7), ((byte)77), ((byte)121), ((byte)77), ((byte)111), ((byte)110), ((byte)101), ((byte)121), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)72), ((byte)172), ((byte)109), ((byte)3), ((byte)108), ((byte)91), ((byte)109), ((byte)3), ((byte)8) };
-            d.Price = 100;
-            d.Discount = 8;
-            p = d;
-            ref Product r = ref l[1];
-            f.Name = new byte[21];
-            f.Name = new byte[] { ((byte)11), ((byte)70), ((byte)97), ((byte)109), ((byte)105), ((byte)108), ((byte)121), ((byte)65), ((byte)108), ((byte)98), ((byte)117), ((byte)109), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)252), ((byte)172), ((byte)109), ((byte)3), ((byte)108) };
-            f.Price = 80;
-            f.Discount = 15;
-            r = f;
-            ref Product s = ref l[2];
-            i.Name = new byte[21];
-            i.Name = new byte[] { ((byte)11), ((byte)83), ((byte)99), ((byte)114), ((byte)101), ((byte)101), ((byte)110), ((byte)83), ((byte)97), ((byte)118), ((byte)101), ((byte)114), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)176), ((byte)173), ((byte)109), ((byte)3), ((byte)108) };
-            i.Price = 20;
-            i.Discount = 10;
-            s = i;
-            Products = l;
+            myMoney.Name = new byte[] { ((byte)7), ((byte)77), ((byte)121), ((byte)77), ((byte)111), ((byte)110), ((byte)101), ((byte)121), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)72), ((byte)172), ((byte)109), ((byte)3), ((byte)108), ((byte)91), ((byte)109), ((byte)3), ((byte)8) };
+            myMoney.Price = 100;
+            myMoney.Discount = 8;
+            firstSlot = myMoney;
+            ref Product secondSlot = ref products[1];
+            familyAlbum.Name = new byte[21];
+            familyAlbum.Name = new byte[] { ((byte)11), ((byte)70), ((byte)97), ((byte)109), ((byte)105), ((byte)108), ((byte)121), ((byte)65), ((byte)108), ((byte)98), ((byte)117), ((byte)109), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)252), ((byte)172), ((byte)109), ((byte)3), ((byte)108) };
+            familyAlbum.Price = 80;
+            familyAlbum.Discount = 15;
+            secondSlot = familyAlbum;
+            ref Product thirdSlot = ref products[2];
+            screenSaver.Name = new byte[21];
+            screenSaver.Name = new byte[] { ((byte)11), ((byte)83), ((byte)99), ((byte)114), ((byte)101), ((byte)101), ((byte)110), ((byte)83), ((byte)97), ((byte)118), ((byte)101), ((byte)114), ((byte)255), ((byte)0), ((byte)0), ((byte)0), ((byte)176), ((byte)173), ((byte)109), ((byte)3), ((byte)108) };
+            screenSaver.Price = 20;
+            screenSaver.Discount = 10;
+            thirdSlot = screenSaver;
+            Products = products;
             System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Delphi.Units.System).TypeHandle);
             System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Windows).TypeHandle);
             System.Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(typeof(Elrevia.Vcl.Units.Messages).TypeHandle);
