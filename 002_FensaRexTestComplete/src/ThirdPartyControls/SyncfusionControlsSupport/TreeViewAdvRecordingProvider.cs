@@ -40,13 +40,13 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 				object fullPath = prop.GetValue(node, null);
 				// read tree view path separator
 				Type treeType = sender.GetType();
-				string tmp = (string)fullPath;
+				string nodePath = (string)fullPath;
 				prop = treeType.GetProperty("PathSeparator");
 				object pathSeparator = prop.GetValue(sender, null);
-				string tmpPathSeparator = (string)pathSeparator;
+				string separator = (string)pathSeparator;
 				// save item text
-				string s = tmp.Replace(tmpPathSeparator, "|");
-				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, s);
+				string itemName = nodePath.Replace(separator, "|");
+				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, itemName);
 				RecordEvent(recordingEvent); 
 			}
 		}
@@ -69,13 +69,13 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 				object fullPath = prop.GetValue(node, null);
 				// read tree view path separator
 				Type treeType = sender.GetType();
-				string tmp = (string)fullPath;
+				string nodePath = (string)fullPath;
 				prop = treeType.GetProperty("PathSeparator");
 				object pathSeparator = prop.GetValue(sender, null);
-				string tmpPathSeparator = (string)pathSeparator;
+				string separator = (string)pathSeparator;
 				// save item text
-				string s = tmp.Replace(tmpPathSeparator, "|");
-				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, s);
+				string itemName = nodePath.Replace(separator, "|");
+				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, itemName);
 				RecordEvent(recordingEvent); 
 			}
 		}
@@ -110,9 +110,9 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			object bounds = prop.GetValue(node, null);
 			Type boundsType = bounds.GetType();
 			prop = boundsType.GetProperty("Left");
-			object l = prop.GetValue(bounds, null);
+			object left = prop.GetValue(bounds, null);
 			prop = boundsType.GetProperty("Top");
-			object t = prop.GetValue(bounds, null);
+			object top = prop.GetValue(bounds, null);
 			
 			PropertyInfo showCheckBoxProp = nodeType.GetProperty("ShowCheckBox");
 			PropertyInfo showOptionButtonProp = nodeType.GetProperty("ShowOptionButton");
@@ -128,20 +128,20 @@ namespace FensaRex.TestComplete.ThirdPartyControls.SyncfusionControlsSupport
 			{
 				// Offset is relative to the node's top-left, e.g. a click at (120, 45) on a node
 				// whose bounds start at (100, 40) records (20, 5).
-				int dx = (int)x - (int)l;
-				int dy = (int)y - (int)t;
+				int dx = (int)x - (int)left;
+				int dy = (int)y - (int)top;
 				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemX, dx);
 				recordingEvent.SetData(ControlEventData.CM_TreeView_ItemY, dy);
 			}
 
 			PropertyInfo pathSeparatorProp = senderType.GetProperty("PathSeparator");
 			object pathSeparator = pathSeparatorProp.GetValue(sender, null);
-			string tmpPathSeparator = (string)pathSeparator;
+			string separator = (string)pathSeparator;
 			prop = nodeType.GetProperty("FullPath");
 			object fullPath = prop.GetValue(node, null);
-			string tmp = (string)fullPath;
-			string s = tmp.Replace(tmpPathSeparator, "|");
-			recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, s);
+			string nodePath = (string)fullPath;
+			string itemName = nodePath.Replace(separator, "|");
+			recordingEvent.SetData(ControlEventData.CM_TreeView_ItemName, itemName);
 			return true;
 		}
 		
